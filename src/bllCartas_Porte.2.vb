@@ -104,7 +104,7 @@ Partial Public Class bllCartas_Porte
         umaCarta_Porte.AgenciaEnvialia = umUtilizador.AgenciaEnvialia
         umaCarta_Porte.CodigoClienteEnvialia = umUtilizador.CodigoClienteEnvialia
 
-        Using dtAux As DataTable = Envialia.Client.Inserir_Carta_Porte(umaCarta_Porte, Sub() Operacao())
+        Using dtAux As DataTable = Integration.Fornecedores.Envialia.Client.Inserir_Carta_Porte(umaCarta_Porte, Sub() Operacao())
 
             ' When no table comes back, the external fields and labels are not stored.
             If Not dtAux Is Nothing Then
@@ -173,7 +173,7 @@ Partial Public Class bllCartas_Porte
         If String.IsNullOrEmpty(umaCarta_Porte.Serie) Then
             getNextNumber(umaCarta_Porte)
         End If
-        Using dtAux As DataTable = CTTExpresso.CTTExpressoHelper.Inserir(umaCarta_Porte, Sub() Operacao())
+        Using dtAux As DataTable = Integration.Fornecedores.CTTExpresso.CTTExpressoHelper.Inserir(umaCarta_Porte, Sub() Operacao())
             If Not dtAux Is Nothing Then
                 Dim EtiquetaList As New List(Of clsEtiqueta)
                 For Each dr As DataRow In dtAux.Rows

@@ -110,7 +110,7 @@ Public Class bllCaixas
             Dim PlBD = PL.Where(Function(p) p.PackingList.ToLower = x.PackingList.ToLower).FirstOrDefault
             If Not PlBD Is Nothing Then
 
-                For Each loc In x.Localizadores
+                For Each loc As clsLocalizadorNCaixas In x.Localizadores
                     Dim locBD = PlBD.Localizadores.Where(Function(y) y.Localizador.ToLower = loc.Localizador.ToLower)
 
                     ' Sums all stored rows for the locator. With no match the sum is 0, so Picadas
@@ -255,7 +255,7 @@ Public Class bllCaixas
             strtabla &= "<th style=""width:50px""><></th>"
             strtabla &= "</tr>"
 
-            For Each loc In PL.Localizadores
+            For Each loc As clsLocalizadorNCaixas In PL.Localizadores
                 If loc.NCaixas <> loc.Picadas Then
                     ' Contador starts at 1, so odd rows (the first one included) get the grey
                     ' background.

@@ -1,0 +1,4 @@
+Partial Public Class ContaTalnoNix
+    Public Property Conta As String
+    Public Property Nome As String
+End Class

@@ -1,0 +1,4 @@
+Partial Public Class ContactoFuncao
+    Public Property ContactoFuncao As Integer
+    Public Property Descricao As String
+End Class

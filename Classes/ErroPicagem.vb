@@ -1,0 +1,4 @@
+Partial Public Class ErroPicagem
+    Public Property BarCode As String
+    Public Property Erro As String
+End Class

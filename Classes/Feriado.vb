@@ -1,0 +1,4 @@
+Partial Public Class Feriado
+    Public Property Data As Date
+    Public Property Descricao As String
+End Class

@@ -1,0 +1,4 @@
+Public Enum FormatoEtiqueta
+    A4
+    Termica
+End Enum

@@ -1,0 +1,4 @@
+Partial Public Class Localidade
+    Public Property Localidade As String
+    Public Property CodigoPostal As String
+End Class

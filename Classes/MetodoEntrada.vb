@@ -1,0 +1,3 @@
+Partial Public Class MetodoEntrada
+    Public Property Descricao As String
+End Class

@@ -1,0 +1,4 @@
+Public Enum PerimetroFormulasCalculo
+    SomaTodosLados
+    Parisiemans
+End Enum

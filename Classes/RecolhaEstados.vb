@@ -1,0 +1,5 @@
+Public Enum RecolhaEstados
+    Registada
+    Recolhida
+    Anulada
+End Enum

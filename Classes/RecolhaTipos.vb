@@ -1,0 +1,4 @@
+Public Enum RecolhaTipos
+    Recolha
+    Entrega
+End Enum

@@ -1,0 +1,6 @@
+Public Enum TaskEstados
+    Pendente
+    EmExecucao
+    Executada
+    Erro
+End Enum

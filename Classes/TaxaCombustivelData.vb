@@ -1,0 +1,3 @@
+Partial Public Class TaxaCombustivelData
+    Public Property Data As Date
+End Class

@@ -1,0 +1,5 @@
+Public Enum TipoEtiqueta
+    Carta_Porte
+    PDF
+    URL
+End Enum

@@ -1,0 +1,4 @@
+Partial Public Class clsCargos
+    Public Property Cargo As String
+    Public Property Descricao As String
+End Class

@@ -1,0 +1,10 @@
+Partial Public Class clsCliente_Carta_Porte_DACs
+    Public Property ID As Guid
+    Public Property CartaPorte As String
+    Public Property Cliente As String
+    Public Property Data As Date
+    Public Property NomeDestinatario As String
+    Public Property Assinado As Boolean
+    Public Property URL As String
+    Public Property Observacoes As String
+End Class

@@ -1,0 +1,4 @@
+Partial Public Class clsParametros
+    Public Property PastaTabelas As String
+    Public Property PastaAnexos As String
+End Class

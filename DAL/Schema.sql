@@ -1,0 +1,1 @@
+-- The tables the DAL uses (PostgreSQL). Column names are the entity properties in lower case.

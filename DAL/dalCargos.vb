@@ -1,0 +1,11 @@
+Public Class dalCargos
+    Inherits dalTabelaA1(Of clsCargos)
+
+    Public Sub New()
+        MyBase.New("cargos", "Cargo")
+    End Sub
+
+    Public Shared Function GetInstance() As dalCargos
+        Return New dalCargos()
+    End Function
+End Class

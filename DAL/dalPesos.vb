@@ -1,0 +1,11 @@
+Public Class dalPesos
+    Inherits dalTabelaA1(Of clsPesos)
+
+    Public Sub New()
+        MyBase.New("pesos", "Servico", "Pacote", "Peso")
+    End Sub
+
+    Public Shared Function GetInstance() As dalPesos
+        Return New dalPesos()
+    End Function
+End Class
