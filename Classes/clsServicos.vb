@@ -1,7 +1,6 @@
 Partial Public Class clsServicos
     Public Property Servico As String
     Public Property Descricao As String
-    Public Property Tipo_Servico As String
     Public Property Ativo As Boolean
     Public Property Empresa As String
     Public Property Empresa_Servico As String

@@ -28,7 +28,6 @@ Public Class TaxasCombustivel
                     End Sub)
     End Sub
 
-    ' The date's diesel price and each service's rate given, replacing those already stored for it.
     Public Sub Inserir(Data As Date, Taxas As List(Of TaxaCombustivel), Operador As String, ValorGasoleoReferencia As Decimal)
         EmTransacao(Sub()
                         Executar("INSERT INTO taxas_combustivel_gasoleo (data, valor, operador) VALUES (@p0::date, @p1, @p2) ON CONFLICT (data) DO UPDATE SET valor = EXCLUDED.valor, operador = EXCLUDED.operador", Data, ValorGasoleoReferencia, Operador)

@@ -6,7 +6,7 @@ Partial Public Class dalCartas_Porte
         Return String.Format("(@p{0}::text IS NULL OR @p{0} = '' OR EXISTS (SELECT 1 FROM servicos s WHERE s.servico = cp.servico AND s.empresa = @p{0}))", i)
     End Function
 
-    Private Shared Function BOArr(ByVal valores As IEnumerable(Of String)) As String()
+    Private Shared Function BOArr(ByVal valores As IEnumerable(Of String)) As Object
         Return If(valores, New List(Of String)).ToArray()
     End Function
 
@@ -325,6 +325,9 @@ Partial Public Class dalCartas_Porte
                         For Each cp In CartasPorte
                             If Not String.IsNullOrEmpty(cp.Num_Carta_Porte_Ext) AndAlso ExistTrackingNumbers(New List(Of String) From {cp.Num_Carta_Porte_Ext}).Count > 0 Then Continue For
                             If String.IsNullOrEmpty(cp.Empresa_Externa) Then cp.Empresa_Externa = "ups"
+                            If cp.Tipo = Nothing Then cp.Tipo = "E"c
+                            If cp.Tipo_Destinatario = Nothing Then cp.Tipo_Destinatario = "E"c
+                            If String.IsNullOrEmpty(cp.Estado) Then cp.Estado = "Aberta"
                             getNextNumber(cp)
                             Inserir(cp)
                         Next
@@ -423,7 +426,7 @@ Partial Public Class dalCartas_Porte
     End Sub
 
     Public Function getPODsDigitais() As List(Of PODDigital)
-        Return LerLista(Of PODDigital)("SELECT p.*, cp.cartaporte FROM cp_pods p JOIN cartas_porte cp ON cp.id = p.cartaporte WHERE p.digital ORDER BY p.data")
+        Return LerLista(Of PODDigital)("SELECT p.id, cp.cartaporte, p.estafeta, p.assinatura, p.imagem, p.data FROM cp_pods p JOIN cartas_porte cp ON cp.id = p.cartaporte WHERE p.digital ORDER BY p.data")
     End Function
 
     Public Sub EliminarPODsDigitais(ByVal Pods As List(Of Guid))

@@ -172,7 +172,7 @@ Partial Public Class dalCartas_Porte
     End Function
 
     Public Function FichaNumero(ByVal CartaPorte As String) As clsCartas_Porte
-        Return ComPacotes(LerFicha(Of clsCartas_Porte)("SELECT * FROM cartas_porte WHERE cartaporte = @p0", CartaPorte))
+        Return ComReclamacao(ComPacotes(LerFicha(Of clsCartas_Porte)("SELECT * FROM cartas_porte WHERE cartaporte = @p0", CartaPorte)))
     End Function
 
     Public Function PesquisaNumeroCartaPorteExt(ByVal Numero_Carta_Porte_Ext As String, ByVal Empresa As String) As clsCartas_Porte

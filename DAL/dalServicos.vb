@@ -68,7 +68,6 @@ Public Class dalServicos
         Return LerLista(Of ServicoCustoAdicional)("SELECT * FROM custos_adicionais ORDER BY custoadicional")
     End Function
 
-    ' The client's conversion for each service (or the one asked): its table's, else the service's.
     Public Function getVolumetriaServico(codigo As String, servico As String) As List(Of clsVolumetriaServico)
         Return LerLista(Of clsVolumetriaServico)("SELECT @p0::text AS cliente, s.servico, COALESCE(h.conversao, s.conversao) AS conversao FROM servicos s LEFT JOIN cliente_servico_precos h ON h.servico = s.servico AND h.cliente = @p0 WHERE COALESCE(@p1, '') IN ('', s.servico) ORDER BY s.servico", codigo, servico)
     End Function
@@ -86,7 +85,6 @@ Public Class dalServicos
         Return Tabela("SELECT s.servico, s.descricao, z.zona, NOT EXISTS (SELECT 1 FROM cliente_servico_precos h WHERE h.servico = s.servico AND h.cliente = @p1) AS tabelageral FROM servicos s" & ZonaPais & " WHERE s.ativo ORDER BY s.servico", Pais, If(Cliente, ""))
     End Function
 
-    ' The active services with a zone for the destination country, and the current one.
     Public Function ServicosPaisCodigoPostal(PaisOrigem As String, PaisDestino As String, Cliente As String, CodigoPostalOrigem As String, CodigoPostalDestino As String, ServicoAtual As String) As List(Of clsServicos)
         Return LerLista(Of clsServicos)("SELECT s.* FROM servicos s WHERE s.servico = @p2 OR (s.ativo AND EXISTS (SELECT 1 FROM zonas_paises zp WHERE zp.servico = s.servico AND zp.pais = @p0 AND zp.cliente IN (@p1, ''))) ORDER BY s.servico", PaisDestino, If(Cliente, ""), ServicoAtual)
     End Function
@@ -95,7 +93,7 @@ Public Class dalServicos
         Return LerLista(Of clsZona_Clientes)("SELECT * FROM zona_clientes WHERE servico = @p0 ORDER BY cliente, zona", servico)
     End Function
 
-    ' A zone of the service, its countries in zonas_paises (general, cliente ''); saving a known one replaces it.
+    ' Countries go to zonas_paises (general, cliente ''), weights to pesos; saving a known key replaces it.
     Public Sub GravarServicoZona(r As ServicoZona)
         EmTransacao(Sub()
             If r.ServicoZona > 0 Then deleteServicoZona(r.ServicoZona)
@@ -111,7 +109,6 @@ Public Class dalServicos
         Executar("WITH sz AS (DELETE FROM servico_zonas WHERE servicozona = @p0 RETURNING *) DELETE FROM zonas_paises zp USING sz WHERE zp.servico = sz.servico AND zp.zona = sz.zona AND zp.cliente = ''", ServicoZona)
     End Sub
 
-    ' A package type of the service, its weight brackets in pesos; saving a known one replaces it.
     Public Sub GravarServicoPacotePesos(r As ServicoPacotesPesos)
         EmTransacao(Sub()
             If r.ServicoPacote > 0 Then deleteServicoPacote(r.ServicoPacote)
@@ -148,7 +145,7 @@ Public Class dalServicos
         r.TabelaGeral = (t = "")
         r.Zonas = LerLista(Of ServicoZona)("SELECT * FROM servico_zonas WHERE servico = @p0 ORDER BY zona", Servico)
         For Each z In r.Zonas
-            z.Paises = LerLista(Of clsPaises)("SELECT zp.pais, p.nome FROM zonas_paises zp LEFT JOIN paises p ON p.pais = zp.pais WHERE zp.servico = @p0 AND zp.zona = @p1 AND zp.cliente = '' ORDER BY zp.pais", Servico, z.Zona)
+            z.Paises = LerLista(Of clsPaises)("SELECT pais FROM zonas_paises WHERE servico = @p0 AND zona = @p1 AND cliente = '' ORDER BY pais", Servico, z.Zona)
         Next
         r.PacotesPesos = LerLista(Of ServicoPacotesPesos)("SELECT * FROM servico_pacotes_pesos WHERE servico = @p0 ORDER BY pacote", Servico)
         For Each p In r.PacotesPesos
@@ -161,11 +158,10 @@ Public Class dalServicos
         Return r
     End Function
 
-    ' Saves the client's table of a service (the general one when Cliente is empty); lists left Nothing stay as stored.
     Public Sub gravarServicoClientePesosECustosAdicionaisPrecos(r As ClienteServicoPrecos, Operador As String)
         Dim s = r.Servico, c = If(r.Cliente, "")
         EmTransacao(Sub()
-            Executar("INSERT INTO cliente_servico_precos (cliente, servico, modofaturacao, desconto, conversao, operador) VALUES (@p0, @p1, @p2, @p3, @p4, @p5) ON CONFLICT (cliente, servico) DO UPDATE SET modofaturacao = EXCLUDED.modofaturacao, desconto = EXCLUDED.desconto, conversao = EXCLUDED.conversao, operador = EXCLUDED.operador", c, s, r.ModoFaturacao, r.Desconto, r.Conversao, Operador)
+            Substituir("cliente_servico_precos", s, c, {New With {.Servico = s, .Cliente = c, r.ModoFaturacao, r.Desconto, r.Conversao, Operador}})
             Substituir("zonas_precos", s, c, r.Precos?.Select(Function(p) New With {.Servico = s, .Cliente = c, p.Zona, p.Pacote, p.Peso, p.Preco}))
             Substituir("zona_preco_kg", s, c, r.PrecosKG?.Select(Function(p) New With {.Servico = s, .Cliente = c, p.Zona, p.Pacote, p.Preco}))
             Substituir("servico_custos_adicionais", s, c, r.CustosAdicionais?.Select(Function(p) New With {.Servico = s, .Cliente = c, p.CustoAdicional, p.Valor, Operador}))
@@ -189,12 +185,11 @@ Public Class dalServicos
         End Sub)
     End Sub
 
-    ' Every client with a table for the service (or a row of that cost) gets the value.
     Public Sub AlterarCustoAdicionalValorTodosClientes(Servico As String, CustoAdicional As String, Valor As Decimal, Operador As String)
-        Executar("INSERT INTO servico_custos_adicionais (servico, cliente, custoadicional, valor, operador) SELECT @p0, cliente, @p1, @p2, @p3 FROM (SELECT cliente FROM cliente_servico_precos WHERE servico = @p0 UNION SELECT cliente FROM servico_custos_adicionais WHERE servico = @p0 AND custoadicional = @p1) c ON CONFLICT (servico, cliente, custoadicional) DO UPDATE SET valor = EXCLUDED.valor, operador = EXCLUDED.operador", Servico, CustoAdicional, Valor, Operador)
+        Executar("INSERT INTO servico_custos_adicionais (servico, cliente, custoadicional, valor, operador) SELECT @p0, cliente, @p1, @p2, @p3 FROM cliente_servico_precos WHERE servico = @p0 ON CONFLICT (servico, cliente, custoadicional) DO UPDATE SET valor = EXCLUDED.valor, operador = EXCLUDED.operador", Servico, CustoAdicional, Valor, Operador)
     End Sub
 
-    ' Copies the origin's table of each service; prices of the service's zones of type I take PercentagemImportacao, the others PercentagemExportacao.
+    ' Prices of the service's zones of type I take PercentagemImportacao, the others PercentagemExportacao.
     Public Sub CopiarTabelas(ClienteOrigem As String, ClienteDestino As String, Servicos As List(Of String), EliminarTabelas As Boolean, PercentagemImportacao As Decimal, PercentagemExportacao As Decimal, TiposVolumesExtras As Boolean, CustosAdicionais As Boolean, Pesos As Boolean, PesosAdicionais As Boolean, Desconto As Boolean)
         Dim o = If(ClienteOrigem, ""), d = If(ClienteDestino, "")
         Dim preco = "round(preco * (1 + (CASE WHEN (SELECT sz.tipo FROM servico_zonas sz WHERE sz.servico = t.servico AND sz.zona = t.zona) = 'I' THEN @p3 ELSE @p4 END) / 100), 2)"
@@ -214,7 +209,6 @@ Public Class dalServicos
         Next
     End Sub
 
-    ' The rows of each service's table in use for the client (its own, else the general one); per-kilo prices have no weight.
     Public Function getEmpresaClienteTabelaPrecos(Cliente As String, Servicos As List(Of String), Tipo As String) As List(Of EmpresaClienteServicoPrecos)
         Return LerLista(Of EmpresaClienteServicoPrecos)("WITH t AS (SELECT servico, zona, cliente, pacote, peso, preco FROM zonas_precos UNION ALL SELECT servico, zona, cliente, pacote, NULL, preco FROM zona_preco_kg) " &
             "SELECT s.empresa, @p0::text AS cliente, t.servico, t.zona, sz.tipo, t.pacote, t.peso, t.preco FROM t JOIN servicos s ON s.servico = t.servico LEFT JOIN servico_zonas sz ON sz.servico = t.servico AND sz.zona = t.zona " &
@@ -238,7 +232,7 @@ Public Class dalServicos
     ' service's); mode V prices each volume, any other the total; the price is the first weight bracket at or
     ' above that weight (past the last, plus the per-kilo price for each kilo more), less the table's discount;
     ' the fuel surcharge is the service's rate in force today (its latest date not after today); the extra costs
-    ' asked for, and the extra volume type, add to the total.
+    ' the table has for the options asked for (COD and insurance as a percentage of their amount) add to the total.
     Friend Shared Function Cotar(Cliente As String, Pais As String, Pacote As String, Peso As Decimal, C As Decimal, L As Decimal, A As Decimal, Volumes As Integer, Pedido As PedidoCotacao) As List(Of CotacaoValor)
         Volumes = Math.Max(Volumes, 1)
         Dim lista As New List(Of CotacaoValor)
@@ -248,43 +242,29 @@ Public Class dalServicos
             Dim servico = CStr(s("servico")), zona = CStr(s("zona")), t = CStr(s("tabela"))
             Dim cot As New CotacaoValor With {.Servico = servico, .ModoFaturacao = s("modo"), .TabelaGeral = If(t = "", "*", ""), .Extras = New List(Of Extras)}
             lista.Add(cot)
-            Dim escaloes = Tabela("SELECT peso, preco FROM zonas_precos WHERE servico = @p0 AND zona = @p1 AND cliente = @p2 AND pacote = @p3 ORDER BY peso", servico, zona, t, Pacote).Rows.Cast(Of DataRow).ToList()
-            Dim kg = Valor("SELECT preco FROM zona_preco_kg WHERE servico = @p0 AND zona = @p1 AND cliente = @p2 AND pacote = @p3", servico, zona, t, Pacote)
-            Dim preco = Function(w As Decimal) As Decimal?
-                            Dim e = escaloes.FirstOrDefault(Function(r) CDec(r("peso")) >= w)
-                            If e IsNot Nothing Then Return CDec(e("preco"))
-                            If escaloes.Count = 0 OrElse kg Is Nothing Then Return Nothing
-                            Return CDec(escaloes.Last()("preco")) + Math.Ceiling(w - CDec(escaloes.Last()("peso"))) * CDec(kg)
-                        End Function
+            Dim preco = Function(w As Decimal) Valor("SELECT COALESCE((SELECT preco FROM zonas_precos WHERE servico = @p0 AND zona = @p1 AND cliente = @p2 AND pacote = @p3 AND peso >= @p4 ORDER BY peso LIMIT 1), " &
+                "(SELECT p.preco + ceil(@p4 - p.peso) * k.preco FROM zonas_precos p JOIN zona_preco_kg k USING (servico, zona, cliente, pacote) WHERE servico = @p0 AND zona = @p1 AND cliente = @p2 AND pacote = @p3 ORDER BY p.peso DESC LIMIT 1))", servico, zona, t, Pacote, w)
             Dim pesoVolume = Math.Max(Peso, C * L * A * CDec(s("conversao")))
-            Dim v = If(s("modo") = "V", preco(pesoVolume) * Volumes, preco(pesoVolume * Volumes))
-            If Not v.HasValue Then
+            Dim v = If(s("modo") = "V", preco(pesoVolume), preco(pesoVolume * Volumes))
+            If v Is Nothing Then
                 cot.Erros = "Sem preço para " & (pesoVolume * Volumes) & " kg na zona " & zona
                 Continue For
             End If
-            cot.Valor = Math.Round(v.Value * (1 - CDec(s("desconto")) / 100), 2)
+            cot.Valor = Math.Round(CDec(v) * If(s("modo") = "V", Volumes, 1) * (1 - CDec(s("desconto")) / 100), 2)
             cot.TaxaCombustivel = Math.Round(cot.Valor * CDec(s("taxa")) / 100, 2)
             cot.ValorFinal = cot.Valor + cot.TaxaCombustivel
-            cot.Extras = ExtrasCotacao(servico, t, Pacote, Volumes, Pedido)
+            cot.Extras = ExtrasCotacao(servico, t, Pedido)
             cot.ValorTotal = cot.ValorFinal + cot.Extras.Sum(Function(e) e.ValorFinal)
         Next
         Return lista
     End Function
 
-    ' The extra costs asked for (a percentage of the COD or insured amount where the cost is one) and the extra volume type.
-    Private Shared Function ExtrasCotacao(Servico As String, t As String, Pacote As String, Volumes As Integer, p As PedidoCotacao) As List(Of Extras)
-        Dim base As New Dictionary(Of String, Decimal)
-        If p IsNot Nothing Then
-            If p.COD Then base("COD") = p.CODValor
-            If p.Seguro Then base("SEGURO") = p.SeguroValor
-            If p.DAC Then base("DAC") = 0
-            If p.EntregaParticulares Then base("PARTICULARES") = 0
-            If p.EntregaSabado Then base("ENTREGA_SABADO") = 0
-            If p.SaidaSabado Then base("SAIDA_SABADO") = 0
-        End If
-        Return LerLista(Of Extras)("SELECT c.custoadicional AS extra, c.descricao, COALESCE(v.valor, 0) AS valor, CASE WHEN c.percentagem THEN round(COALESCE(v.valor, 0) * b.base / 100, 2) ELSE COALESCE(v.valor, 0) END AS valorfinal FROM unnest(@p2::text[], @p5::numeric[]) b(extra, base) JOIN custos_adicionais c ON c.custoadicional = b.extra " &
-            "LEFT JOIN servico_custos_adicionais v ON v.custoadicional = c.custoadicional AND v.servico = @p0 AND v.cliente = @p1 UNION ALL SELECT t.pacote, COALESCE(tp.descricao, t.pacote), t.valor, t.valor * @p4 FROM servico_tipos_volume_extra t LEFT JOIN tipos_pacote tp ON tp.pacote = t.pacote WHERE t.servico = @p0 AND t.cliente = @p1 AND t.pacote = @p3",
-            Servico, t, base.Keys.ToArray(), Pacote, Volumes, base.Values.ToArray())
+    Private Shared Function ExtrasCotacao(Servico As String, t As String, p As PedidoCotacao) As List(Of Extras)
+        If p Is Nothing Then Return New List(Of Extras)
+        Return LerLista(Of Extras)("SELECT c.custoadicional AS extra, c.descricao, v.valor, CASE WHEN c.percentagem THEN round(v.valor * b.base / 100, 2) ELSE v.valor END AS valorfinal " &
+            "FROM (VALUES ('COD', @p2, @p3), ('SEGURO', @p4, @p5), ('DAC', @p6, 0), ('PARTICULARES', @p7, 0), ('ENTREGA_SABADO', @p8, 0), ('SAIDA_SABADO', @p9, 0)) b(extra, pedido, base) " &
+            "JOIN custos_adicionais c ON c.custoadicional = b.extra JOIN servico_custos_adicionais v ON v.custoadicional = b.extra AND v.servico = @p0 AND v.cliente = @p1 WHERE b.pedido ORDER BY 1",
+            Servico, t, p.COD, p.CODValor, p.Seguro, p.SeguroValor, p.DAC, p.EntregaParticulares, p.EntregaSabado, p.SaidaSabado)
     End Function
 
 End Class

@@ -6,8 +6,7 @@ Public Module LogisticaComum
 
     Public Function LogCliente() As String
         Dim u = New clsUtilizadores With {.Username = Chave("LC"), .Nome = "Cliente logística", .Particular = False, .EmailsValidacaoPackingList = "val1@x.pt;val2@x.pt",
-            .LogisticaModeloEmailValidacaoPackingList = "M1", .Servicos = New List(Of clsClienteServico), .DiasRecolha = New List(Of UtilizadorDiaRecolha),
-            .ContasTerceiros = New List(Of clsContaTerceiros), .Permissoes = New List(Of PermissaoSistema)}
+            .LogisticaModeloEmailValidacaoPackingList = "M1"}
         bllUtilizadores.Inserir(u)
         Return u.Username
     End Function

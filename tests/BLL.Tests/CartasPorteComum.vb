@@ -10,7 +10,7 @@ Public Module CartasPorteComum
         Return bllUtilizadores.FichaCompleta(u.Username)
     End Function
 
-    ''' <summary>A service with roomy limits (a fixed name is made once, then reset).</summary>
+    ''' <summary>A fixed name is made once, then reset.</summary>
     Public Function NovoServico(Optional ByVal Empresa As String = "", Optional ByVal Servico As String = Nothing) As clsServicos
         Dim s As New clsServicos With {.Servico = If(Servico, Chave("S")), .Ativo = True, .Empresa = Empresa, .Empresa_Servico = "STD", .Cobranca = True, .DAC = True, .Seguro = True,
             .Conversao = 0.0002D, .N_Volumes_MAX = 9, .Peso_Max = 99, .Peso_Max_CP = 999, .Volumetria_MAX = 999, .Volumetria_Max_CP = 999, .Largura_MAX = 9, .Comprimento_MAX = 9, .Altura_MAX = 9, .PerimetroMAX = 99}
@@ -18,7 +18,6 @@ Public Module CartasPorteComum
         Return bllServicos.Ficha(s.Servico)
     End Function
 
-    ''' <summary>A note (not stored) from Lisbon to Porto with n parcels of 2 kg.</summary>
     Public Function NovaCarta(ByVal Cliente As clsUtilizadores, ByVal Servico As clsServicos, Optional ByVal n As Integer = 1) As clsCartas_Porte
         Dim cp As New clsCartas_Porte With {.Cliente = Cliente.Username, .Utilizador = Cliente.Username, .Servico = Servico.Servico, .Tipo_Pacote = "PKG",
             .NomeRemetente = "R", .Morada1Remetente = "Rua 1", .CodigoPostalRemetente = "1000-001", .CidadeRemetente = "Lisboa", .PaisRemetente = "PT",

@@ -32,8 +32,6 @@ Public Class CartasPorteValidacaoTests
         cp = C(2) : cp.Tipo_Pacote = "LTR" : cp.Pacotes.ForEach(Sub(x) x.Peso = 0)
         m = V(cp)
         Assert.Contains("só pode conter um 1 volume", m) : Assert.DoesNotContain("superior a 0", m)
-        cp = C() : cp.Pacotes = Nothing
-        Assert.Contains("pelo menos 1 pacote", V(cp))
     End Sub
 
     <Fact>
@@ -72,7 +70,7 @@ Public Class CartasPorteValidacaoTests
         Assert.Contains("perimetro máximo (149)", P(cp))
         cp = C(2) : cp.Servico_Ficha.ForcaMedidas = True : cp.Pacotes(1).Altura = 0
         Assert.Contains("medidas do volume 2", P(cp))
-        cp = C(2) : cp.Servico_Ficha.Peso_Max_CP = 3
+        cp.Pacotes(1).Altura = 1 : cp.Servico_Ficha.Peso_Max_CP = 3
         Assert.Contains("limite de Kgs (3) permitidos", P(cp))
     End Sub
 

@@ -1,3 +1,6 @@
+' The tests share one database and the BLL's shared caches: they run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Helpers shared by the tests: unique keys, and the mails in the pickup folder.
 ''' </summary>

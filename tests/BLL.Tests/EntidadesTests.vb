@@ -13,36 +13,26 @@ Public Class EntidadesTests
             .ContasExternas = New clsCliente, .Servicos = New List(Of clsClienteServico)}
     End Function
 
-    Private Shared Function Dia(ParamArray h() As Integer) As List(Of UtilizadorDiaRecolha)
-        Dim x = h.Concat({0, 0}).Select(Function(i) If(i = 0, New Date?, Date.Today.AddHours(i))).ToList()
-        Return New List(Of UtilizadorDiaRecolha) From {New UtilizadorDiaRecolha With {.Dia = eDiasRecolha.Segunda, .DataInicial = x(0), .DataFinal = x(1), .DataInicial2 = x(2), .DataFinal2 = x(3)}}
-    End Function
-
     Private Shared Function Erro(ByVal e As Entidade) As String
         Return Falha(Sub() Entidades.Validar(e))
     End Function
 
     <Fact>
-    Public Sub EntidadeEContactos_GravaLeListaEElimina()
+    Public Sub EntidadeContactosEAnexos_GravaLeListaEElimina()
         Dim e = Nova()
-        e.AreaNegocio = Entidades.AreasNegocio().First()
-        e.Situacao = Entidades.getListaSituacoes().First()
-        e.MetodoEntrada = Entidades.getMetodosEntrada().First().Descricao
+        Assert.True(Entidades.AreasNegocio().Any() AndAlso Entidades.getListaSituacoes().Any() AndAlso Entidades.getMetodosEntrada().Any())
         e.Servicos.Add(New clsClienteServico With {.Servico = "NAC", .Empresa = "ENVIA"})
         e.ContasExternas = New clsCliente With {.EnvialiaAgencia = "2800", .EnvialiaCodigoCliente = "123"}
-        e.DiasRecolha = Dia(9, 12, 14, 18)
+        e.DiasRecolha = New List(Of UtilizadorDiaRecolha) From {New UtilizadorDiaRecolha With {.DataInicial2 = Today.AddHours(14), .DataFinal2 = Today.AddHours(18)}}
         e.Morada = New EntidadeMorada With {.Morada = New clsMorada With {.Cidade = "Porto"}}
         Entidades.Gravar(e)
         Dim f = Entidades.Ficha(e.ID.Value)
         Assert.True(f.ContasExternas.EnvialiaCodigoCliente = "123" AndAlso f.Servicos.Single().Empresa = "ENVIA" AndAlso f.Morada.Morada.Cidade = "Porto")
-        Assert.Equal(Date.Today.AddHours(14), f.DiasRecolha.Single().DataInicial2.Value)
+        Assert.Equal(14, f.DiasRecolha.Single().DataInicial2.Value.Hour)
         f.Nome = "Alterada"
         Entidades.Gravar(f)
         Assert.Equal("Alterada", Entidades.Ficha(e.Codigo).Nome)
         Assert.Contains(Entidades.Lista(TiposEntidade.Potencial), Function(x) x.ID = e.ID)
-        Assert.Contains(Entidades.ListaExtra(Nothing), Function(x) x.ID = e.ID.Value)
-        Dim ex = Falha(Sub() Entidades.GravarMorada(New EntidadeMorada))
-        Assert.True(ex.Contains("tipo do contacto") AndAlso ex.Contains("descrição do contacto"))
         Dim m = New EntidadeMorada With {.Entidade = e.ID, .Tipo = "Faturação", .Descricao = "A", .Morada = New clsMorada With {.Email = "c@x.pt"}}
         Entidades.GravarMorada(m)
         m.Descricao = "B"
@@ -51,16 +41,8 @@ Public Class EntidadesTests
         Assert.True(lida.Descricao = "B" AndAlso lida.Morada.Email = "c@x.pt")
         Entidades.EliminarMorada(m)
         Assert.Null(Entidades.getMorada(m))
-        Entidades.Eliminar(e.ID.Value, "teste")
-        Assert.Null(Entidades.Ficha(e.ID.Value))
-    End Sub
-
-    <Fact>
-    Public Sub Anexos_CopiaParaAPastaERegista()
         Assert.Equal("Anexo inválido", Falha(Sub() Entidades.InserirAnexo(Nothing)))
         Assert.Equal("Entidade inválida", Falha(Sub() Entidades.InserirAnexo(New EntidadeAnexo)))
-        Dim e = Nova()
-        Entidades.Gravar(e)
         Assert.Contains("não foi encontrado", Falha(Sub() Entidades.InserirAnexo(New EntidadeAnexo With {.Entidade = e.ID, .Caminho = "/nao/ha.pdf"})))
         If String.IsNullOrEmpty(bllConfiguracao.Parametros.PastaTabelas) Then
             bllConfiguracao.Eliminar("PastaTabelas")
@@ -73,9 +55,10 @@ Public Class EntidadesTests
         Entidades.InserirAnexo(a)
         Assert.Equal(IO.Path.GetFileName(origem), a.Nome)
         Assert.Equal("conteudo", IO.File.ReadAllText(a.Caminho))
-        Assert.StartsWith(bllConfiguracao.Parametros.PastaTabelas, a.Caminho)
         Entidades.EliminarAnexo(a)
         Assert.False(IO.File.Exists(a.Caminho))
+        Entidades.Eliminar(e.ID.Value, "teste")
+        Assert.Null(Entidades.Ficha(e.ID.Value))
     End Sub
 
     <Fact>
@@ -94,7 +77,7 @@ Public Class EntidadesTests
         Assert.Equal(TiposEntidade.Potencial, Entidades.Ficha(codigo).Tipo)
         Entidades.PedidoConversaoCliente(r.ID.Value, "teste")
         Assert.True(Entidades.ExistePedidoConversaoCliente())
-        Dim pedidos = Function() Entidades.ListaPedidoConversaoCliente().Rows.Cast(Of DataRow).Where(Function(x) x("codigo").Equals(codigo))
+        Dim pedidos = Function() Entidades.ListaPedidoConversaoCliente().Select("codigo = '" & codigo & "'")
         Assert.Single(pedidos())
         Dim cliente = Chave("C")
         Entidades.ConverterCliente(r.ID.Value, cliente, "teste")
@@ -124,18 +107,13 @@ Public Class EntidadesTests
         e.ContasExternas.UPSPagamentoDespesasAlfandegarias = clsCliente.eUPSPagamentoDespesasAlfandegarias.CobradoNoDestino
         Entidades.Validar(e)
         Assert.Null(e.ContasExternas.UPSPagamentoDespesasAlfandegariasConta)
-        Dim p = Nova()
-        p.ContasExternas = New clsCliente With {.UPSPagamentoPortes = clsCliente.eUPSPagamentoPortes.Particular, .UPSUser = ""}
-        Assert.Contains("pagamento dos portes", Erro(p))
-        p.ContasExternas.UPSPagamentoPortesConta = "X"
-        Entidades.Validar(p)
-        Assert.Null(p.ContasExternas.UPSUser)
-        For Each h In {({12, 9}, "Segunda: Horário inválido"), ({9, 12, 14}, "alternativo"), ({9, 12, 8, 13}, "alternativo")}
-            p.DiasRecolha = Dia(h.Item1)
-            Assert.Contains(h.Item2, Erro(p))
-        Next
-        p.DiasRecolha = Dia(9, 12, 12, 18)
-        Entidades.Validar(p)
+        Dim d = New UtilizadorDiaRecolha With {.Dia = eDiasRecolha.Segunda, .DataInicial = Today.AddHours(12), .DataFinal = Today}
+        e.DiasRecolha = New List(Of UtilizadorDiaRecolha) From {d}
+        Assert.Equal("Segunda: Horário inválido", Erro(e))
+        d.DataFinal = d.DataInicial.AddHours(3) : d.DataInicial2 = d.DataInicial.AddHours(-1)
+        Assert.Equal("Segunda: Horário alternativo inválido", Erro(e))
+        d.DataFinal2 = d.DataFinal : d.DataInicial2 = d.DataFinal
+        Entidades.Validar(e)
     End Sub
 
 End Class

@@ -24,9 +24,11 @@ Public Class PackingListsTests
         Dim c = LogCliente(), n = Chave("PL")
         Dim l = PL(n, "LOK", 2, "LDIF", 10)
         l.Localizadores(0).Picadas = 2 : l.Localizadores(1).Picadas = 7
-        bllCaixas.Enviar_Email(c, New List(Of PackingListCaixas) From {l, PL(n & "B")}, "op@x.pt", "op")
-        Dim m = Mails(n).Single()
-        For Each t In {"val1@x.pt", "val2@x.pt", "op@x.pt", "<td>LDIF</td><td>10</td><td>7</td><td>3</td>", n & "B</td><td colspan=""4"">"}
+        bllCaixas.Enviar_Email(c, New List(Of PackingListCaixas) From {l, PL(n & "B")}, n & "@x.pt", "op")
+        Dim m = Mails(n & "@x.pt").Single()
+        Assert.Contains("To: val1@x.pt, val2@x.pt, " & n & "@x.pt", m)
+        m = Text.Encoding.UTF8.GetString(Convert.FromBase64String(m.Substring(m.IndexOf(vbCrLf & vbCrLf))))
+        For Each t In {"<td>LDIF</td><td>10</td><td>7</td><td>3</td>", n & "B</td><td colspan=""4"">"}
             Assert.Contains(t, m)
         Next
         Assert.DoesNotContain("LOK", m)

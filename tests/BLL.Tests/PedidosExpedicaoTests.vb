@@ -1,6 +1,7 @@
 Imports Classes
 Imports Classes.Logistica
 Imports BLL.Logistica
+Imports Pedidos = BLL.Logistica.bllPedidos_Expedicao
 
 Public Class PedidosExpedicaoTests
 
@@ -16,61 +17,61 @@ Public Class PedidosExpedicaoTests
         Dim x = LogCaixa(c, "L1", "PL", p)
         bllCaixas.Inserir(x)
         Dim pe = Pedido(c, "L1")
-        bllPedidos_Expedicao.Inserir(pe)
+        Pedidos.Inserir(pe)
         pe.Observacoes = "Frágil"
-        bllPedidos_Expedicao.Alterar(pe)
-        Dim f = bllPedidos_Expedicao.Ficha(pe.Numero)
+        Pedidos.Alterar(pe)
+        Dim f = Pedidos.Ficha(pe.Numero)
         Assert.Equal({"Frágil", "Destino", c}, {f.Observacoes, f.Morada.Nome, f.Cliente.Username})
-        Assert.Equal(pe.Numero, bllPedidos_Expedicao.getPedidoExpedicaoReferencia(c, pe.Referencia))
-        Assert.Contains(bllPedidos_Expedicao.Lista(enumPedidoExpedicaoEstado.Pendente, Date.Today, c), Function(y) y.Pedido_Expedicao = pe.Pedido_Expedicao)
-        Assert.Equal(pe.Pedido_Expedicao, bllPedidos_Expedicao.RegistarCaixa(pe.Pedido_Expedicao, x.Barcode, "CP" & c).Pedido_Expedicao)
-        Assert.Equal(1S, bllPedidos_Expedicao.Ficha(pe.Pedido_Expedicao).LocalizadorNCaixas.Single().Picadas)
-        Assert.Equal({"L1"}, bllCaixas.getClienteLocalizadores(c, True))
-        bllPedidos_Expedicao.Finalizar(pe.Pedido_Expedicao, "op")
-        Dim e = bllPedidos_Expedicao.getEstadosNotSend(c)
-        Assert.Equal({enumPedidoExpedicaoEstado.Pendente, enumPedidoExpedicaoEstado.EmPreparacao, enumPedidoExpedicaoEstado.Finalizado}, e.Select(Function(y) y.Estado))
-        bllPedidos_Expedicao.setEstadosSendData(e)
-        Assert.Empty(bllPedidos_Expedicao.getEstadosNotSend(c))
-        Dim s = bllPedidos_Expedicao.getPedidosExpedicaoNotSend(c).Single()
+        Assert.Equal(pe.Numero, Pedidos.getPedidoExpedicaoReferencia(c, pe.Referencia))
+        Assert.Contains(Pedidos.Lista(enumPedidoExpedicaoEstado.Pendente, Date.Today, c), Function(y) y.Pedido_Expedicao = pe.Pedido_Expedicao)
+        Assert.Equal(pe.Pedido_Expedicao, Pedidos.RegistarCaixa(pe.Pedido_Expedicao, x.Barcode, "CP" & c).Pedido_Expedicao)
+        Assert.Equal(1S, Pedidos.Ficha(pe.Pedido_Expedicao).LocalizadorNCaixas.Single().Picadas)
+        Pedidos.Finalizar(pe.Pedido_Expedicao, "op")
+        Dim e = Pedidos.getEstadosNotSend(c)
+        Assert.Equal({1, 2, 3}, e.Select(Function(y) CInt(y.Estado)))
+        Pedidos.setEstadosSendData(e)
+        Assert.Empty(Pedidos.getEstadosNotSend(c))
+        Dim s = Pedidos.getPedidosExpedicaoNotSend(c).Single()
         Assert.Equal({"CP" & c, x.Barcode}, {s.Carta_Porte, s.Caixas.Single()})
-        bllPedidos_Expedicao.setPedidosExpedicaoSendData(c, New List(Of Guid) From {pe.Pedido_Expedicao})
-        Assert.Empty(bllPedidos_Expedicao.getPedidosExpedicaoNotSend(c))
-        Assert.Equal(1, bllPedidos_Expedicao.Historico(c, Date.Today, Date.Today, "", New List(Of String)).Single().NCaixas)
-        Dim t = TextoPDF(bllPedidos_Expedicao.ReportPDF(pe.Pedido_Expedicao))
+        Pedidos.setPedidosExpedicaoSendData(c, New List(Of Guid) From {pe.Pedido_Expedicao})
+        Assert.Empty(Pedidos.getPedidosExpedicaoNotSend(c))
+        Assert.Equal(1, Pedidos.Historico(c, Date.Today, Date.Today, "", New List(Of String)).Single().NCaixas)
+        Dim t = TextoPDF(Pedidos.ReportPDF(pe.Pedido_Expedicao))
         Assert.Contains(pe.Referencia, t)
         Assert.Contains(x.Barcode, t)
-        bllPedidos_Expedicao.Eliminar(pe.Pedido_Expedicao)
-        Assert.Null(bllPedidos_Expedicao.Ficha(pe.Pedido_Expedicao))
+        Pedidos.Eliminar(pe.Pedido_Expedicao)
+        Assert.Null(Pedidos.Ficha(pe.Pedido_Expedicao))
     End Sub
 
     <Fact>
     Public Sub Valida_ClienteMoradaELocalizadores()
-        Dim m = Assert.Throws(Of Exception)(Function() bllPedidos_Expedicao.Valida(New clsPedido_Expedicao)).Message
+        Dim m = Assert.Throws(Of Exception)(Function() Pedidos.Valida(New clsPedido_Expedicao)).Message
         For Each t In {"Tem de especificar o cliente.", "Tem de especificar a morada.", "Tem de especificar pelo menos 1 caixa"}
             Assert.Contains(t, m)
         Next
         Dim pe = Pedido("", "L1", "", "")
-        m = Assert.Throws(Of Exception)(Function() bllPedidos_Expedicao.Valida(pe)).Message
+        m = Assert.Throws(Of Exception)(Function() Pedidos.Valida(pe)).Message
         Assert.Equal(2, m.Split({"Tem de especificar o localizador."}, StringSplitOptions.None).Length - 1)
         Assert.Contains("Tem de especificar o cliente.", m)
         pe = Pedido("C", "L1")
         pe.Morada.Cidade = ""
-        Assert.Contains("Tem de preencher a cidade.", Assert.Throws(Of Exception)(Function() bllPedidos_Expedicao.Valida(pe)).Message)
-        Assert.True(bllPedidos_Expedicao.Valida(Pedido("C", "L1")))
+        Assert.Contains("Tem de preencher a cidade.", Assert.Throws(Of Exception)(Function() Pedidos.Valida(pe)).Message)
+        Assert.True(Pedidos.Valida(Pedido("C", "L1")))
     End Sub
 
     <Fact>
     Public Sub NextCode_CresceEAutomaticoNumeraOPedido()
-        Dim n = bllPedidos_Expedicao.NextCode()
-        Assert.True(bllPedidos_Expedicao.NextCode() > n)
+        Dim n = Pedidos.NextCode()
+        Assert.True(Pedidos.NextCode() > n)
         Dim a = New PedidoExpedicaoAutomatico With {.Cliente = Chave("X"), .Referencia = Chave("R"), .LocalizadorNCaixas = Pedido("", "L1").LocalizadorNCaixas}
-        Assert.Equal("O cliente não foi encontrado", bllPedidos_Expedicao.InserirPedidoExpedicaoAutomatico(a).Erro)
+        Assert.Equal("O cliente não foi encontrado", Pedidos.InserirPedidoExpedicaoAutomatico(a).Erro)
         a.Cliente = LogCliente()
-        Dim r = bllPedidos_Expedicao.InserirPedidoExpedicaoAutomatico(a)
+        Dim r = Pedidos.InserirPedidoExpedicaoAutomatico(a)
         Assert.True(r.Numero > n + 1)
-        Assert.Equal(a.Referencia, bllPedidos_Expedicao.Ficha(r.Numero).Referencia)
+        Assert.Equal(a.Referencia, Pedidos.Ficha(r.Numero).Referencia)
+        Assert.True(Pedidos.NumeroPedidosSemExpedicao() > 0)
         Dim pe = Pedido(a.Cliente, "L2")
-        bllPedidos_Expedicao.Inserir(New List(Of clsPedido_Expedicao) From {pe})
+        Pedidos.Inserir(New List(Of clsPedido_Expedicao) From {pe})
         Assert.True(pe.Numero > r.Numero)
     End Sub
 

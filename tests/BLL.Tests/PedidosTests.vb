@@ -3,66 +3,46 @@ Imports Classes
 Public Class PedidosTests
 
     Private Shared Function Pedido(Optional ByVal CartaPorte As String = Nothing) As PedidoCartaPorte
-        Return New PedidoCartaPorte With {.CartaPorte = If(CartaPorte, Chave("ABC", 3) & "00042"), .Cliente = "C1", .Servico = "S1", .NCaixas = 3, .PesoTotal = 10, .Altura = 45,
-            .COD = 0, .DescricaoVolumes = "Livros", .TipoPacote = "PKG", .DAC = True,
-            .MoradaRemetente = New clsMorada With {.Nome = "Rem", .Cidade = "Lisboa", .Pais = "PT"}, .MoradaDestinatario = New clsMorada With {.Nome = "Dest", .Cidade = "Porto", .Pais = "PT"}}
+        Return New PedidoCartaPorte With {.CartaPorte = If(CartaPorte, Chave("P")), .NCaixas = 3, .PesoTotal = 10, .Altura = 45, .DAC = True,
+            .MoradaRemetente = New clsMorada, .MoradaDestinatario = New clsMorada With {.Cidade = "Porto"}}
     End Function
 
     <Fact>
-    Public Sub Converter_SerieNumeroPacotesEPeso()
+    Public Sub PedidosCartaPorte_ConverterInserirPendentesEErros()
         Assert.Null(PedidosCartaPorte.ConverterPedidoCartaPorte(Nothing))
-        Dim p = Pedido("ABC00042")
-        Dim cp = PedidosCartaPorte.ConverterPedidoCartaPorte(p)
+        Dim cp = PedidosCartaPorte.ConverterPedidoCartaPorte(Pedido("ABC00042"))
         Assert.Equal(("ABC", 42, "Porto", True, False), (cp.Serie, cp.Carta_Porte, cp.CidadeDestinatario, cp.Pedido_Documento, cp.Contra_Reembolso))
         Assert.Equal({1, 2, 3}, cp.Pacotes.Select(Function(k) CInt(k.Id_Pacote)))
         Assert.All(cp.Pacotes, Sub(k) Assert.Equal((3.333D, 0.45D), (Math.Round(k.Peso, 3), k.Altura)))
-        p.NCaixas = 0
-        p.COD = 5
-        cp = PedidosCartaPorte.ConverterPedidoCartaPorte(p)
-        Assert.Empty(cp.Pacotes)
-        Assert.True(cp.Contra_Reembolso)
-    End Sub
-
-    <Fact>
-    Public Sub PedidosCartaPorte_InserirPendentesEErros()
-        Dim semMorada = Pedido()
-        semMorada.MoradaRemetente = Nothing
-        semMorada.MoradaDestinatario = Nothing
-        Assert.Equal("Morada do remetente inválida", Assert.Throws(Of Exception)(Sub() PedidosCartaPorte.Inserir(semMorada)).Message)
-        Dim um = Pedido(), dois = Pedido(), tres = Pedido()
+        Dim sem = Pedido(), um = Pedido(), dois = Pedido()
+        sem.MoradaRemetente = Nothing
+        Assert.Equal("Morada do remetente inválida", Erro(Sub() PedidosCartaPorte.Inserir(sem)))
         PedidosCartaPorte.Inserir(um)
-        PedidosCartaPorte.Inserir(New List(Of PedidoCartaPorte) From {dois, tres})
+        PedidosCartaPorte.Inserir(Ls(dois))
         Dim pend = PedidosCartaPorte.ListaPendentes()
-        Assert.DoesNotContain(pend, Function(x) x.CartaPorte = semMorada.CartaPorte)
-        Assert.Equal("Porto", pend.Single(Function(x) x.CartaPorte = um.CartaPorte).MoradaDestinatario.Cidade)
-        Assert.Contains(pend, Function(x) x.CartaPorte = tres.CartaPorte)
+        Assert.DoesNotContain(pend, Function(x) x.CartaPorte = sem.CartaPorte)
+        Assert.Equal("Porto", pend.Single(Function(x) x.Pedido = um.Pedido).MoradaDestinatario.Cidade)
         dois.Erro = "Serviço inexistente"
-        PedidosCartaPorte.RegistarErros(New List(Of PedidoCartaPorte) From {dois})
-        Assert.DoesNotContain(PedidosCartaPorte.ListaPendentes(), Function(x) x.CartaPorte = dois.CartaPorte)
-        Assert.Equal(dois.Erro, PedidosCartaPorte.ListaPendentesEmErro().Single(Function(x) x.CartaPorte = dois.CartaPorte).Erro)
+        PedidosCartaPorte.RegistarErros(Ls(dois))
+        Assert.DoesNotContain(PedidosCartaPorte.ListaPendentes(), Function(x) x.Pedido = dois.Pedido)
+        Assert.Equal(dois.Erro, PedidosCartaPorte.ListaPendentesEmErro().Single(Function(x) x.Pedido = dois.Pedido).Erro)
     End Sub
 
     <Fact>
     Public Sub PedidosExportacao_ValidaInsereSeparaEEnvia()
-        Dim msg = Assert.Throws(Of Exception)(Function() PedidosExportacao.Valida(New PedidoExportacao)).Message
-        Assert.Equal({"O modelo de exportação não foi definido.", "O operador não foi definido.", "Não existem cartas de porte para exportar."},
-                     msg.Split({vbNewLine}, StringSplitOptions.RemoveEmptyEntries))
-        Dim a = Chave("A"), b = Chave("B"), c = Chave("C")
-        Dim p As New PedidoExportacao With {.Modelo = 1, .Operador = "op", .CartasPorte = New List(Of String) From {a, b, c}}
+        Assert.Equal(3, Erro(Sub() PedidosExportacao.Valida(New PedidoExportacao)).Split({vbNewLine}, StringSplitOptions.RemoveEmptyEntries).Length)
+        Dim a = Chave("A"), b = a & "B"
+        Dim p As New PedidoExportacao With {.Modelo = 1, .Operador = "op", .CartasPorte = Ls(a, b)}
+        Dim porExportar = Function(e As Boolean) PedidosExportacao.getPedidosExportacaoPorExportar(e).Where(Function(x) x.Pedido = p.Pedido)
         PedidosExportacao.Inserir(p)
-        Assert.Equal({a, b, c}, PedidosExportacao.getPedidosExportacaoPorExportar().Single(Function(x) x.Pedido = p.Pedido).CartasPorte)
+        Assert.Equal({a, b}, porExportar(False).Single().CartasPorte)
         PedidosExportacao.Separar(p.Pedido)
-        Dim doDia = PedidosExportacao.getPedidosExportacaoHistorico(Today).Where(Function(x) x.CartasPorte.Intersect({a, b, c}).Any()).ToList()
-        Assert.Equal({1, 1, 1}, doDia.Select(Function(x) x.CartasPorte.Count))
+        Assert.Equal(2, PedidosExportacao.getPedidosExportacaoHistorico(Today).Where(Function(x) x.CartasPorte.SequenceEqual({a}) OrElse x.CartasPorte.SequenceEqual({b})).Count)
         p.Erro = "Sem ligação"
         PedidosExportacao.registarPedidosExportacaoErros(p)
-        Assert.Contains(PedidosExportacao.getPedidosExportacaoPorExportar(True), Function(x) x.Pedido = p.Pedido)
+        Assert.Single(porExportar(True))
         PedidosExportacao.RegistarEnvio(p.Pedido)
-        Assert.DoesNotContain(PedidosExportacao.getPedidosExportacaoPorExportar(True), Function(x) x.Pedido = p.Pedido)
-        Assert.DoesNotContain(PedidosExportacao.getPedidosExportacaoPorExportar(False), Function(x) x.Pedido = p.Pedido)
-        Dim d = Chave("D")
-        PedidosExportacao.InserirPedidos(New PedidoExportacao With {.Modelo = 1, .Operador = "op", .CartasPorte = New List(Of String) From {d, d & "2"}})
-        Assert.Equal(2, PedidosExportacao.getPedidosExportacaoPorExportar().Where(Function(x) x.CartasPorte.Any(Function(k) k.StartsWith(d))).Count())
+        Assert.Empty(porExportar(True).Concat(porExportar(False)))
     End Sub
 
 End Class

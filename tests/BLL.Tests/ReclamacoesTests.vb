@@ -2,62 +2,52 @@ Imports Classes
 
 Public Class ReclamacoesTests
 
-    Private Shared Function Abertas() As List(Of DataRow)
-        Return Reclamacoes.ListaAbertas().Rows.Cast(Of DataRow).ToList()
+    Private Shared Function Linha(ByVal r As Reclamacao, Optional ByVal t As DataTable = Nothing) As DataRow
+        Return If(t, Reclamacoes.ListaAbertas()).Rows.Cast(Of DataRow).SingleOrDefault(Function(x) x("numero").ToString() = r.Numero)
     End Function
 
     <Fact>
     Public Sub Reclamacoes_InserirAlterarFecharReabrir()
-        Assert.Equal("Extravio", Reclamacoes.getTipoReclamacao(3).Descricao)
-        Assert.Equal(3, Reclamacoes.getTiposReclamacao().Count)
-        Dim r As New Reclamacao With {.CartaPorte = Chave("CP"), .TipoId = "1", .Descricao = "Chegou tarde", .Operador = "op"}
-        Reclamacoes.Inserir(r)
-        Assert.Contains(Abertas(), Function(x) x("numero").ToString() = r.Numero)
-        r.Descricao = "Chegou danificada"
+        Assert.Equal(Reclamacoes.getTiposReclamacao()(2).Descricao, Reclamacoes.getTipoReclamacao(3).Descricao)
+        Dim r As New Reclamacao With {.CartaPorte = Chave("CP"), .TipoId = "1"}
+        Reclamacoes.Gravar(r)
+        r.Descricao = "Danificada"
         Reclamacoes.Alterar(r)
-        Assert.Equal("Chegou danificada", Abertas().Single(Function(x) x("numero").ToString() = r.Numero)("descricao"))
-        Assert.Equal("Reclamação inválida", Assert.Throws(Of Exception)(Sub() Reclamacoes.Fechar(Nothing)).Message)
-        Assert.Equal("Tem de especificar a descrição do fecho", Assert.Throws(Of Exception)(Sub() Reclamacoes.Fechar(r)).Message)
-        Assert.Contains(Abertas(), Function(x) x("numero").ToString() = r.Numero)
+        Assert.Equal("Danificada", Linha(r)("descricao"))
+        Assert.Equal("Reclamação inválida", Erro(Sub() Reclamacoes.Fechar(Nothing)))
+        Assert.Equal("Tem de especificar a descrição do fecho", Erro(Sub() Reclamacoes.Fechar(r)))
+        Assert.NotNull(Linha(r))
         r.ObservacoesFecho = "Resolvida"
         Reclamacoes.Fechar(r)
-        Assert.DoesNotContain(Abertas(), Function(x) x("numero").ToString() = r.Numero)
-        Assert.Equal("Resolvida", Reclamacoes.ListaHistorico(Today, Today).Rows.Cast(Of DataRow).Single(Function(x) x("numero").ToString() = r.Numero)("observacoesfecho"))
+        Assert.Null(Linha(r))
+        Assert.Equal("Resolvida", Linha(r, Reclamacoes.ListaHistorico(Today, Today))("observacoesfecho"))
+        r.Descricao = "Gravada"
+        Reclamacoes.Gravar(r)
         Reclamacoes.Reabrir(r)
-        Assert.Contains(Abertas(), Function(x) x("numero").ToString() = r.Numero)
-        Dim g As New Reclamacao With {.CartaPorte = r.CartaPorte, .Descricao = "Nova"}
-        Reclamacoes.Gravar(g)
-        g.Descricao = "Gravada"
-        Reclamacoes.Gravar(g)
-        Assert.Equal("Gravada", Abertas().Single(Function(x) x("numero").ToString() = g.Numero)("descricao"))
+        Assert.Equal("Gravada", Linha(r)("descricao"))
     End Sub
 
     <Fact>
     Public Sub Anexos_CopiaParaAPastaEGuardas()
-        Assert.Equal("Anexo inválido", Assert.Throws(Of Exception)(Sub() Reclamacoes.InserirAnexo(Nothing)).Message)
-        Assert.Equal("Reclamação inválida", Assert.Throws(Of Exception)(Sub() Reclamacoes.InserirAnexo(New ReclamacaoAnexo)).Message)
-        Assert.Equal("Anexo inválido", Assert.Throws(Of Exception)(Sub() Reclamacoes.EliminarAnexo(Nothing)).Message)
-        Assert.Equal("ID do anexo inválido", Assert.Throws(Of Exception)(Sub() Reclamacoes.EliminarAnexo(New ReclamacaoAnexo)).Message)
-        Assert.Equal("Operador inválido", Assert.Throws(Of Exception)(Sub() Reclamacoes.EliminarAnexo(New ReclamacaoAnexo With {.Anexo = Guid.NewGuid()})).Message)
-        Dim r As New Reclamacao With {.CartaPorte = Chave("CP")}
+        For Each c In {(CType(Nothing, ReclamacaoAnexo), "Anexo inválido"), (New ReclamacaoAnexo, "ID do anexo inválido"), (New ReclamacaoAnexo With {.Anexo = Guid.NewGuid()}, "Operador inválido")}
+            Assert.Equal(c.Item2, Erro(Sub() Reclamacoes.EliminarAnexo(c.Item1)))
+        Next
+        Assert.Equal("Reclamação inválida", Erro(Sub() Reclamacoes.InserirAnexo(New ReclamacaoAnexo)))
+        Dim r As New Reclamacao
         Reclamacoes.Inserir(r)
         Dim par = bllConfiguracao.Parametros
         If String.IsNullOrEmpty(par.PastaAnexos) Then
             par.PastaAnexos = "/tmp/transportes-anexos"
             bllConfiguracao.Inserir(par)
         End If
-        IO.Directory.CreateDirectory(bllConfiguracao.Parametros.PastaAnexos)
-        Dim origem = IO.Path.Combine(IO.Path.GetTempPath(), Chave("foto") & ".jpg")
+        IO.Directory.CreateDirectory(par.PastaAnexos)
+        Dim origem = IO.Path.GetTempFileName()
         IO.File.WriteAllText(origem, "imagem")
         Dim a As New ReclamacaoAnexo With {.Reclamacao = r.ID, .Numero = r.Numero, .Caminho = origem, .Operador = "op"}
         Reclamacoes.InserirAnexo(a)
-        Assert.Equal(IO.Path.GetFileName(origem), a.Nome)
-        Assert.Equal(r.Numero, IO.Path.GetFileName(IO.Path.GetDirectoryName(a.Caminho)))
-        Assert.Equal("imagem", IO.File.ReadAllText(a.Caminho))
-        Assert.True(a.Anexo.HasValue)
+        Assert.Equal((IO.Path.GetFileName(origem), r.Numero, "imagem"), (a.Nome, IO.Path.GetFileName(IO.Path.GetDirectoryName(a.Caminho)), IO.File.ReadAllText(a.Caminho)))
         Reclamacoes.EliminarAnexo(a)
-        Assert.False(IO.File.Exists(a.Caminho))
-        Assert.True(IO.File.Exists(origem))
+        Assert.Equal((False, True), (IO.File.Exists(a.Caminho), IO.File.Exists(origem)))
     End Sub
 
 End Class

@@ -56,13 +56,15 @@ Public Class ReferenciasTests
 
     <Fact>
     Public Sub Parametros_GuardaELeAsPastas()
+        ' Other tests read these folders: the values stay the same folders, and change on every run.
         Dim antes = bllConfiguracao.Parametros()
-        Dim pasta = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), Chave("A"))).FullName
-        bllConfiguracao.Inserir(New clsParametros With {.PastaTabelas = pasta, .PastaAnexos = pasta & "/"})
+        Dim t = IO.Directory.CreateDirectory("/tmp/transportes-tabelas").FullName
+        Dim a = IO.Directory.CreateDirectory("/tmp/transportes-anexos").FullName
+        Dim novo As New clsParametros With {.PastaTabelas = If(antes.PastaTabelas = t, t & "/", t), .PastaAnexos = If(antes.PastaAnexos = a, a & "/", a)}
+        bllConfiguracao.Inserir(novo)
         Dim lidos = bllConfiguracao.Parametros()
-        bllConfiguracao.Inserir(antes)
-        Assert.Equal(pasta, lidos.PastaTabelas)
-        Assert.Equal(pasta & "/", lidos.PastaAnexos)
+        Assert.Equal(novo.PastaTabelas, lidos.PastaTabelas)
+        Assert.Equal(novo.PastaAnexos, lidos.PastaAnexos)
     End Sub
 
     <Fact>

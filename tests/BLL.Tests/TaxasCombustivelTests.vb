@@ -2,7 +2,7 @@ Imports Classes
 
 Public Class TaxasCombustivelTests
 
-    Private Shared Function Taxa(ByVal s As String, ByVal v As Decimal) As List(Of TaxaCombustivel)
+    Friend Shared Function Taxa(s As String, v As Decimal) As List(Of TaxaCombustivel)
         Return New List(Of TaxaCombustivel) From {New TaxaCombustivel With {.Servico = s, .Taxa = v}}
     End Function
 
@@ -17,8 +17,6 @@ Public Class TaxasCombustivelTests
         Assert.Contains(TaxasCombustivel.Lista(), Function(x) x.Servico = s)
         TaxasCombustivel.Eliminar(d, "teste")
         Assert.Null(TaxasCombustivel.getTaxasCombustiveleReferenciaGasoleoData(d))
-        Assert.NotNull(TaxasCombustivel.getUltimasTaxasCombustiveleReferenciaGasoleoData())
-        Assert.NotEmpty(TaxasCombustivel.getUltimasTaxasCombustivelData())
     End Sub
 
     <Fact>

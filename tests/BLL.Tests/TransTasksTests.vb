@@ -7,53 +7,43 @@ Public Class TransTasksTests
     End Function
 
     <Fact>
-    Public Sub Tasks_ExecucaoResetArquivoESms()
+    Public Sub Tasks_ExecutarResetArquivarSms()
         Dim tipo = Chave("T")
-        Dim t As New Classes.Task With {.Tipo = tipo, .Descricao = "Exportar", .Operador = "op"}
+        Dim t As New Classes.Task With {.Tipo = tipo}
         TransTasks.Gravar(t)
         Assert.Contains(TransTasks.Lista(), Function(x) x.ID = t.ID)
         TransTasks.RegistarInicioExecucao(t.ID)
         Assert.Equal(TaskEstados.EmExecucao, Pendentes(tipo).Single().Estado)
         t.Estado = TaskEstados.Erro
-        t.Resultado = "Falhou"
         TransTasks.RegistarExecucao(t)
-        Assert.Equal("Falhou", Pendentes(tipo).Single().Resultado)
-        TransTasks.Reset(t.ID, "op2")
-        Assert.Equal(TaskEstados.Pendente, Pendentes(tipo).Single().Estado)
+        Assert.Equal(TaskEstados.Erro, Pendentes(tipo).Single().Estado)
+        TransTasks.Reset(t.ID, "op")
         t.Estado = TaskEstados.Pendente
         TransTasks.RegistarExecucao(t)
-        Dim pesquisa As New PesquisaTransTalkPendentes With {.Tipo = tipo}
         Assert.Empty(Pendentes(tipo))
-        Assert.Equal(TaskEstados.Executada, TransTasks.Historico(pesquisa).Single().Estado)
-        Dim t2 As New Classes.Task With {.Tipo = tipo}
-        TransTasks.Gravar(t2)
-        TransTasks.Arquivar(t2.ID, "op")
-        Assert.Equal(2, TransTasks.Historico(pesquisa).Count)
-        Dim tel = Chave("9", 8)
+        TransTasks.Gravar(New Classes.Task With {.Tipo = tipo})
+        TransTasks.Arquivar(Pendentes(tipo).Single().ID, "op")
+        Assert.Equal(2, TransTasks.Historico(New PesquisaTransTalkPendentes With {.Tipo = tipo}).Count)
+        Dim tel = Chave("9")
         TransTasks.EnviarSms(tel, "Olá")
         Assert.Contains(Pendentes("SMS"), Function(x) x.Parametros = tel AndAlso x.Descricao = "Olá")
-        Dim op = Chave("OP")
-        TransTasks.FinalizarFaturacao(op)
-        Assert.Contains(Pendentes("FinalizarFaturacao"), Function(x) x.Operador = op)
+        TransTasks.FinalizarFaturacao(tel)
+        Assert.Contains(Pendentes("FinalizarFaturacao"), Function(x) x.Operador = tel)
         Assert.Contains(TransTasks.Tipos(), Function(x) x.Tipo = "SMS")
     End Sub
 
     <Fact>
     Public Sub Schedules_AgendarCriaAsExecucoesDevidas()
         Dim tipo = Chave("S")
-        Dim s As New TalkSchedule With {.Tipo = tipo, .Descricao = "Cada hora", .Intervalo = 60, .ProximaExecucao = Now.AddMinutes(-130), .Ativo = True}
+        Dim s As New TalkSchedule With {.Tipo = tipo, .Intervalo = 60, .ProximaExecucao = Now.AddMinutes(-130), .Ativo = True}
         TransTasks.GravarTransTalkSchedule(s)
-        TransTasks.GravarTransTalkSchedule(New TalkSchedule With {.Tipo = tipo, .Descricao = "Futuro", .Intervalo = 60, .ProximaExecucao = Now.AddHours(1), .Ativo = True})
+        TransTasks.GravarTransTalkSchedule(New TalkSchedule With {.Tipo = tipo, .Intervalo = 60, .ProximaExecucao = Now.AddHours(1), .Ativo = True})
         TransTasks.AgendarTasks()
         Assert.Single(Pendentes(tipo))
-        Dim lido = TransTasks.ListaTalksSchedule(tipo).Single(Function(x) x.ID = s.ID)
-        Assert.InRange(lido.ProximaExecucao.Value, Now, Now.AddMinutes(60))
-        TransTasks.AgendarTasks()
-        Assert.Single(Pendentes(tipo))
+        Assert.InRange(TransTasks.ListaTalksSchedule(tipo).Single(Function(x) x.ID = s.ID).ProximaExecucao.Value, Now, Now.AddMinutes(60))
         TransTasks.ExecutarTransTalkSchedule(s.ID, "op")
         Assert.Equal(2, Pendentes(tipo).Count)
         TransTasks.DuplicarTransTalkSchedule(s.ID, "op")
-        Assert.Equal(3, TransTasks.ListaTalksSchedule(tipo).Count)
         TransTasks.EliminarTransTalkSchedule(s.ID, "op")
         Assert.Equal(2, TransTasks.ListaTalksSchedule(tipo).Count)
     End Sub

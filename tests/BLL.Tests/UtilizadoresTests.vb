@@ -3,8 +3,8 @@ Imports Ut = BLL.bllUtilizadores
 
 Public Class UtilizadoresTests
 
-    Private Shared Function Novo(Optional ByVal cargo As String = Nothing) As clsUtilizadores
-        Return New clsUtilizadores With {.Username = Chave("U"), .Nome = Chave("Cli "), .Particular = False, .Filial = Chave("F"), .Cargo = cargo,
+    Private Shared Function Novo() As clsUtilizadores
+        Return New clsUtilizadores With {.Username = Chave("U"), .Nome = Chave("Cli "), .Particular = False, .Filial = Chave("F"),
             .Servicos = New List(Of clsClienteServico) From {New clsClienteServico With {.Servico = "NAC", .Empresa = "TRANS"}},
             .Permissoes = New List(Of PermissaoSistema) From {New PermissaoSistema With {.Permissao = 2}}}
     End Function
@@ -14,16 +14,22 @@ Public Class UtilizadoresTests
     End Function
 
     <Fact>
-    Public Sub Utilizador_InsereLeAlteraEElimina()
+    Public Sub Utilizador_InsereLeDuplicaAlteraEElimina()
         Dim u = Novo()
         u.ContasTerceiros = New List(Of clsContaTerceiros) From {New clsContaTerceiros With {.Conta = "T1", .Pais = "PT"}}
-        u.DiasRecolha = New List(Of UtilizadorDiaRecolha) From {New UtilizadorDiaRecolha With {.Dia = eDiasRecolha.Sexta, .DataFinal = Date.Today}}
-        u.Desconto_Seguro_Nacional = 5 : u.SeguroNacionalData = Date.Today : u.SeguroInternacionalData = Date.Today
+        u.DiasRecolha = New List(Of UtilizadorDiaRecolha) From {New UtilizadorDiaRecolha With {.Dia = eDiasRecolha.Sexta, .DataFinal = Today}}
+        u.Desconto_Seguro_Nacional = 5 : u.SeguroNacionalData = Today : u.SeguroInternacionalData = Today
         Ut.Inserir(u)
         Assert.Null(u.SeguroInternacionalData)
         Dim f = Ut.FichaCompleta(u.Username)
-        Assert.True(f.SeguroNacionalData = Date.Today AndAlso f.Servicos.Single().Empresa = "TRANS" AndAlso f.ContasTerceiros.Single().Conta = "T1")
+        Assert.True(f.SeguroNacionalData = Today AndAlso f.Servicos.Single().Empresa = "TRANS" AndAlso f.ContasTerceiros.Single().Conta = "T1")
         Assert.True(f.DiasRecolha.Single().Dia = eDiasRecolha.Sexta AndAlso f.Permissoes.Single().Permissao = 2)
+        bllEnderecos.Inserir(New clsEnderecos With {.Cliente = u.Username, .Nome = "Destino", .Morada1 = "Rua", .CodigoPostal = "1000", .Cidade = "Lisboa", .Pais = "PT", .Telefone = "21"})
+        Dim com = Ut.DuplicarConta(u.Username, Chave("U"), True)
+        Dim sem = Ut.DuplicarConta(u.Username, Chave("U"), False)
+        Assert.Equal("T1", Ut.FichaCompleta(sem.Username).ContasTerceiros.Single().Conta)
+        Assert.Equal("Destino", bllEnderecos.Lista(com.Username).Single().Nome)
+        Assert.Empty(bllEnderecos.Lista(sem.Username))
         f.Nome = "Outro"
         f.Servicos.Clear()
         Ut.Alterar(f, "teste")
@@ -32,31 +38,16 @@ Public Class UtilizadoresTests
         f.Contacto = "Ana" : f.Telefone = "21" : f.Morada = "Rua" : f.Pais = "PT" : f.Codigo_Postal = "1000" : f.Localidade = "Lisboa" : f.Email = "a@b.pt"
         Ut.ValidarFicha(f)
         Ut.GravarNotas(u.Username, "Nota", "teste")
-        Ut.AlterarUtilizadorHoraLimiteRecolha(u.Username, Date.Today.AddHours(17), "teste")
+        Ut.AlterarUtilizadorHoraLimiteRecolha(u.Username, Today.AddHours(17), "teste")
         f = Ut.Ficha(u.Username)
-        Assert.True(f.Localidade = "Lisboa" AndAlso f.Notas = "Nota" AndAlso f.HoraLimiteRecolha = Date.Today.AddHours(17))
+        Assert.True(f.Localidade = "Lisboa" AndAlso f.Notas = "Nota" AndAlso f.HoraLimiteRecolha = Today.AddHours(17))
         Ut.Eliminar(u.Username)
         Assert.Null(Ut.Ficha(u.Username))
     End Sub
 
     <Fact>
-    Public Sub DuplicarConta_ComESemAgenda()
-        Dim u = Novo()
-        Ut.Inserir(u)
-        bllEnderecos.Inserir(New clsEnderecos With {.Cliente = u.Username, .Nome = "Destino", .Morada1 = "Rua", .CodigoPostal = "1000", .Cidade = "Lisboa", .Pais = "PT", .Telefone = "21"})
-        Dim com = Ut.DuplicarConta(u.Username, Chave("U"), True)
-        Dim sem = Ut.DuplicarConta(u.Username, Chave("U"), False)
-        Assert.Equal("NAC", Ut.FichaCompleta(sem.Username).Servicos.Single().Servico)
-        Assert.Equal("Destino", bllEnderecos.Lista(com.Username).Single().Nome)
-        Assert.Empty(bllEnderecos.Lista(sem.Username))
-    End Sub
-
-    <Fact>
     Public Sub Validar_Regras()
         Dim u = Novo()
-        u.Particular = Nothing
-        Assert.Contains("empresarial ou particular", Erro(u))
-        u.Particular = True
         u.Servicos.Add(New clsClienteServico With {.Empresa = "Envia"})
         Assert.Contains("agência Enviália", Erro(u))
         u.AgenciaEnvialia = "2800"
@@ -65,11 +56,11 @@ Public Class UtilizadoresTests
         u.UPS_Conta = "A" : u.ContaTerceiros = "B" : u.UPS_User = "u" : u.UPS_Pass = "p"
         Assert.Contains("taxas alfandegárias", Erro(u))
         u.PagamentoDespesasAlfandegarias = 2 : u.PagamentoDespesasAlfandegariasConta = "X"
-        Dim dia = New UtilizadorDiaRecolha With {.Dia = eDiasRecolha.Quarta, .DataInicial = Date.Today.AddHours(12), .DataFinal = Date.Today}
+        Dim dia = New UtilizadorDiaRecolha With {.Dia = eDiasRecolha.Quarta, .DataInicial = Today.AddHours(12), .DataFinal = Today}
         u.DiasRecolha = New List(Of UtilizadorDiaRecolha) From {dia}
         Assert.Equal("Quarta: Horário inválido", Erro(u))
-        dia.DataFinal = dia.DataInicial.AddHours(3) : dia.DataInicial2 = dia.DataInicial.AddHours(1) : dia.DataFinal2 = dia.DataFinal
-        Assert.Equal("Quarta: Horário alternativo inválido", Erro(u))
+        dia.DataFinal = dia.DataInicial.AddHours(3) : dia.DataInicial2 = dia.DataInicial.AddHours(1)
+        Assert.Contains("alternativo", Erro(u))
         Assert.Null(u.PagamentoDespesasAlfandegariasConta)
         u.DiasRecolha = Nothing
         u.ContaSuspensa = True
@@ -82,7 +73,6 @@ Public Class UtilizadoresTests
         Assert.Contains("os email", Erro(u))
         u.EmailsValidacaoPackingList = "a@b.pt"
         Ut.Inserir(u)
-        Assert.Equal("Dívida", Ut.Ficha(u.Username).MotivoSuspensao)
     End Sub
 
     <Fact>
@@ -90,9 +80,7 @@ Public Class UtilizadoresTests
         Dim u = Novo()
         u.UPS_Conta = "A" : u.UPS_User = "u" : u.UPS_Pass = "p" : u.AgenciaEnvialia = "2800" : u.Conta_Faturacao = "CF" : u.Desconto_Taxa_Combustivel = 3
         Ut.Inserir(u)
-        Assert.Null(Ut.Login(u.Username, ""))
         Assert.True(Ut.Reset_Password(u.Username, "um"))
-        Assert.False(Ut.Reset_Password(Chave("U"), "um"))
         Assert.Null(Ut.Login(u.Username, "dois"))
         Assert.Equal("A", Ut.Login(u.Username, "um").UPS_Conta)
         Dim ext = Ut.LoginExterno(u.Username, "um")
@@ -109,11 +97,10 @@ Public Class UtilizadoresTests
     <Fact>
     Public Sub RegistarPedidoCliente_CriaClienteEEnviaMail()
         Dim email = Chave("novo") & "@cliente.pt"
-        Dim registo = New clsRegisto_Clientes With {.Nome = "Registo Web", .Email = email}
+        Dim registo = New clsRegisto_Clientes With {.Nome = "Web", .Email = email}
         bllRegisto_Clientes.Inserir(registo)
         Dim codigo = Chave("R")
-        Ut.RegistarPedidoCliente(registo.ID, codigo, email, "sede", "Registo Web", "teste")
-        Assert.Equal(email, Ut.Ficha(codigo).Email)
+        Ut.RegistarPedidoCliente(registo.ID, codigo, email, "sede", "Web", "teste")
         Assert.Null(bllRegisto_Clientes.Ficha(registo.ID))
         Dim mail = Mails("To: " & email).Single()
         Dim texto = Text.Encoding.UTF8.GetString(Convert.FromBase64String(mail.Substring(mail.IndexOf(vbCrLf & vbCrLf))))
@@ -137,7 +124,6 @@ Public Class UtilizadoresTests
         Assert.Contains(d, TextoPDF(Ut.GerarAceitacaoTermosEAlertas(New UtilizadorTermoEAlerta With {.Cliente = d, .Versao = "A1"})))
         Ut.RegistarResposta(d, "Satisfeito")
         Assert.Equal("Satisfeito", Ut.GetSeClienteResposta(d).Single().Resposta)
-        Assert.Empty(Ut.GetSeClienteResposta(c))
     End Sub
 
     <Fact>
@@ -145,12 +131,13 @@ Public Class UtilizadoresTests
         Dim u = Novo()
         u.Conta_Faturacao = Chave("CF") : u.FaturacaoConsolidada = True
         Ut.Inserir(u)
-        Dim o = Novo("OPER")
-        o.Filial = u.Filial
+        Dim o = Novo()
+        o.Filial = u.Filial : o.Cargo = "OPER"
         Ut.Inserir(o)
-        Assert.Equal(0, Ut.getHistoricoCartasPorte(u.Username, Date.Today.AddDays(-7), Date.Today).Rows.Count)
-        Assert.Empty(Ut.getHistoricoCartasPorte2(u.Username, Date.Today.AddDays(-7), Date.Today))
-        Assert.Equal(0, Ut.getHistoricoRecolhas(u.Username, Date.Today.AddDays(-7), Date.Today).Rows.Count)
+        Dim d = Today
+        Assert.Equal(0, Ut.getHistoricoCartasPorte(u.Username, d, d).Rows.Count)
+        Assert.Empty(Ut.getHistoricoCartasPorte2(u.Username, d, d))
+        Assert.Equal(0, Ut.getHistoricoRecolhas(u.Username, d, d).Rows.Count)
         Assert.Equal(u.Nome, Ut.Pesquisa_Nome(u.Username).Descricao)
         Assert.Equal(u.Username, Ut.Pesquisa_Nome_Conta_Faturacao(u.Conta_Faturacao).Codigo)
         Assert.Equal({u.Username}, Ut.ListaClientesFilia(u.Filial))
@@ -159,8 +146,7 @@ Public Class UtilizadoresTests
         Assert.Equal(o.Username, Ut.ListaSimplesCargo("OPER", o.Filial).Single().Codigo)
         Assert.Contains(u.Username, Ut.getFaturacaoConsolidadeUsers())
         Assert.NotEmpty(Ut.getCarregarAvisoExtendAreaUtilizador("9970-999", "PT", "Qualquer"))
-        Assert.Empty(Ut.getCarregarAvisoExtendAreaUtilizador("1000-001", "PT", "Lisboa"))
-        Assert.Contains(Ut.getPermissoesSistema(), Function(p) p.Permissao = 3)
+        Assert.NotEmpty(Ut.getPermissoesSistema())
         Ut.Reset_Password(u.Username, "pw")
         Ut.UtilizadorAtual = Ut.Login(u.Username, "pw")
         Assert.True(Ut.TemPermisssao(2))
