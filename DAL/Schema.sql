@@ -1,5 +1,5 @@
 -- The tables the DAL uses (PostgreSQL). Column names are the entity properties in lower case.
--- Area A1: reference data (countries, companies, statuses, series, package types first: others need them)
+-- Reference data: countries, companies, statuses, series, package types, zones and prices
 CREATE TABLE paises (pais text PRIMARY KEY, nome text, ue boolean NOT NULL DEFAULT false);
 CREATE TABLE empresas (empresa text PRIMARY KEY, nome text, ativo boolean NOT NULL DEFAULT true);
 CREATE TABLE estados (estado text PRIMARY KEY, descricao text, pda boolean NOT NULL DEFAULT false, interno boolean NOT NULL DEFAULT false, tipoincidencia integer);
@@ -116,7 +116,7 @@ CREATE TABLE logs (
     descricao text
 );
 
--- Area B: users and clients, entities, meetings, carrier accounts, terms and alerts.
+-- Users and clients, entities, meetings, carrier accounts, terms and alerts
 CREATE TABLE entidades (id uuid PRIMARY KEY DEFAULT gen_random_uuid(), codigo text UNIQUE, nome text, nif text, tipo integer, particular boolean,
     filial text, comercial uuid, areanegocio text, situacao text, metodoentrada text, enviofaturaautomaticaemails text,
     envialiaagencia text, envialiacodigocliente text, upsconta text, upsuser text, upspass text, upspagamentoportes integer NOT NULL DEFAULT 0,
@@ -168,7 +168,7 @@ INSERT INTO contas_cttexpresso VALUES ('CTT001', 'b3f1c1de-6a3e-4c55-9a55-0b1f2b
 CREATE TABLE centros_cttexpresso (centro text PRIMARY KEY, nome text, contacto text, morada1 text, morada2 text, codigopostal text, cidade text, estado text, pais text, telefone text, email text);
 INSERT INTO centros_cttexpresso VALUES ('CTTLIS', 'Centro CTT Expresso Lisboa', NULL, 'Rua do Centro 1', NULL, '1000-001', 'Lisboa', NULL, 'PT', '210000000', 'lisboa@ctt.example');
 
--- Area C: services and prices (zones, weights and prices are in A1's zonas_paises, pesos, zonas_precos, zona_preco_kg)
+-- Services and client price tables
 CREATE TABLE servicos (
     servico text PRIMARY KEY, descricao text, ativo boolean NOT NULL DEFAULT true,
     empresa text, empresa_servico text, servicointerno text, contaups text,
@@ -321,7 +321,7 @@ CREATE TABLE cp_pods (id uuid PRIMARY KEY DEFAULT gen_random_uuid(), cartaporte 
     digital boolean NOT NULL DEFAULT false, data timestamp NOT NULL DEFAULT now());
 CREATE TABLE cp_picagens (id serial PRIMARY KEY, cartaporte uuid NOT NULL, barcode text, operador text, data timestamp NOT NULL DEFAULT now());
 
--- Area F: pickups, scans, sessions, routing, proofs, tasks, vehicles, complaints, requests
+-- Pickups, scans, sessions, routing, proofs, tasks, vehicles, complaints, requests
 CREATE TABLE moradas_operacoes (morada uuid PRIMARY KEY DEFAULT gen_random_uuid(), nome text, contacto text, morada1 text, morada2 text,
     codigopostal text, cidade text, estado text, pais text, telefone text, email text);
 CREATE SEQUENCE recolhas_numero_seq;

@@ -1,5 +1,5 @@
 Public Class dalCargos
-    Inherits dalTabelaA1(Of clsCargos)
+    Inherits dalTabelaChave(Of clsCargos)
 
     Public Sub New()
         MyBase.New("cargos", "Cargo")

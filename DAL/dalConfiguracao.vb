@@ -1,5 +1,5 @@
 Public Class dalConfiguracao
-    Inherits dalTabelaA1(Of clsConfiguracao)
+    Inherits dalTabelaChave(Of clsConfiguracao)
 
     Public Sub New()
         MyBase.New("configuracao", "Propriedade")

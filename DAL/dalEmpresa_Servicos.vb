@@ -1,5 +1,5 @@
 Public Class dalEmpresa_Servicos
-    Inherits dalTabelaA1(Of clsEmpresa_Servicos)
+    Inherits dalTabelaChave(Of clsEmpresa_Servicos)
 
     Public Sub New()
         MyBase.New("empresa_servicos", "Empresa", "Servico")

@@ -1,5 +1,5 @@
 Public Class dalEmpresas
-    Inherits dalTabelaA1(Of clsEmpresas)
+    Inherits dalTabelaChave(Of clsEmpresas)
 
     Public Sub New()
         MyBase.New("empresas", "Empresa")

@@ -1,5 +1,5 @@
 Public Class dalEstados
-    Inherits dalTabelaA1(Of clsEstados)
+    Inherits dalTabelaChave(Of clsEstados)
 
     Public Sub New()
         MyBase.New("estados", "Estado")

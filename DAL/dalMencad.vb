@@ -1,5 +1,5 @@
 Public Class dalMencad
-    Inherits dalTabelaA1(Of clsMencad)
+    Inherits dalTabelaChave(Of clsMencad)
 
     Public Sub New()
         MyBase.New("mencad", "Pais", "Codigo_Postal")

@@ -1,5 +1,5 @@
 Public Class dalPaises
-    Inherits dalTabelaA1(Of clsPaises)
+    Inherits dalTabelaChave(Of clsPaises)
 
     Public Sub New()
         MyBase.New("paises", "Pais")

@@ -1,5 +1,5 @@
 Public Class dalPesos
-    Inherits dalTabelaA1(Of clsPesos)
+    Inherits dalTabelaChave(Of clsPesos)
 
     Public Sub New()
         MyBase.New("pesos", "Servico", "Pacote", "Peso")

@@ -1,5 +1,5 @@
 Public Class dalRegisto_Clientes
-    Inherits dalTabelaA1(Of clsRegisto_Clientes)
+    Inherits dalTabelaChave(Of clsRegisto_Clientes)
 
     Public Sub New()
         MyBase.New("registo_clientes", "ID")

@@ -1,5 +1,5 @@
 Public Class dalRegras_Iva
-    Inherits dalTabelaA1(Of clsRegras_Iva)
+    Inherits dalTabelaChave(Of clsRegras_Iva)
 
     Public Sub New()
         MyBase.New("regras_iva", "Codigo")

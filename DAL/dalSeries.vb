@@ -1,5 +1,5 @@
 Public Class dalSeries
-    Inherits dalTabelaA1(Of clsSeries)
+    Inherits dalTabelaChave(Of clsSeries)
 
     Public Sub New()
         MyBase.New("series", "Serie")

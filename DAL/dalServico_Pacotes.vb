@@ -1,5 +1,5 @@
 Public Class dalServico_Pacotes
-    Inherits dalTabelaA1(Of clsServico_Pacotes)
+    Inherits dalTabelaChave(Of clsServico_Pacotes)
 
     Public Sub New()
         MyBase.New("servico_pacotes", "Servico", "Pacotes")

@@ -1,5 +1,5 @@
 Public Class dalTipo_Servico
-    Inherits dalTabelaA1(Of clsTipo_Servico)
+    Inherits dalTabelaChave(Of clsTipo_Servico)
 
     Public Sub New()
         MyBase.New("tipo_servico", "Tipo")

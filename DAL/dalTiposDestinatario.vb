@@ -1,5 +1,5 @@
 Public Class dalTiposDestinatario
-    Inherits dalTabelaA1(Of clsTiposDestinatario)
+    Inherits dalTabelaChave(Of clsTiposDestinatario)
 
     Public Sub New()
         MyBase.New("tipos_destinatario", "TipoDestinatario")

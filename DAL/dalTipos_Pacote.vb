@@ -1,5 +1,5 @@
 Public Class dalTipos_Pacote
-    Inherits dalTabelaA1(Of clsTipos_Pacote)
+    Inherits dalTabelaChave(Of clsTipos_Pacote)
 
     Public Sub New()
         MyBase.New("tipos_pacote", "Pacote")

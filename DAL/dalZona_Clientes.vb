@@ -1,6 +1,6 @@
 ''' <summary>Ficha and Eliminar take no key: they act on the last zone client recorded.</summary>
 Public Class dalZona_Clientes
-    Inherits dalTabelaA1(Of clsZona_Clientes)
+    Inherits dalTabelaChave(Of clsZona_Clientes)
 
     Public Sub New()
         MyBase.New("zona_clientes", "ID")

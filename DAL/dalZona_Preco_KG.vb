@@ -1,5 +1,5 @@
 Public Class dalZona_Preco_KG
-    Inherits dalTabelaA1(Of clsZona_Preco_KG)
+    Inherits dalTabelaChave(Of clsZona_Preco_KG)
 
     Public Sub New()
         MyBase.New("zona_preco_kg", "Servico", "Zona", "Cliente", "Pacote")

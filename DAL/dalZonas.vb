@@ -1,5 +1,5 @@
 Public Class dalZonas
-    Inherits dalTabelaA1(Of clsZonas)
+    Inherits dalTabelaChave(Of clsZonas)
 
     Public Sub New()
         MyBase.New("zonas", "Zona")

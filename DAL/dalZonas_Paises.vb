@@ -1,5 +1,5 @@
 Public Class dalZonas_Paises
-    Inherits dalTabelaA1(Of clsZonas_Paises)
+    Inherits dalTabelaChave(Of clsZonas_Paises)
 
     Public Sub New()
         MyBase.New("zonas_paises", "Servico", "Pais", "Cliente")

@@ -1,5 +1,5 @@
 Public Class dalZonas_Precos
-    Inherits dalTabelaA1(Of clsZonas_Precos)
+    Inherits dalTabelaChave(Of clsZonas_Precos)
 
     Public Sub New()
         MyBase.New("zonas_precos", "Servico", "Zona", "Cliente", "Pacote", "Peso")

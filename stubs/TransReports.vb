@@ -96,7 +96,7 @@ Namespace TransReports
                 Next
             ElseIf TypeOf dado Is DataRow Then
                 Dim r = CType(dado, DataRow)
-                linhas.Add(margem & String.Join("; ", r.Table.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName & ": " & r(c).ToString())))
+                linhas.AddRange(r.Table.Columns.Cast(Of DataColumn).Select(Function(c) margem & c.ColumnName & ": " & r(c).ToString()))
             ElseIf Simples(dado.GetType()) Then
                 linhas.Add(margem & dado.ToString())
             ElseIf TypeOf dado Is IEnumerable Then
