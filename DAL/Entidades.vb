@@ -129,9 +129,9 @@ Public Class Entidades
         EmTransacao(Sub()
                         If Executar("INSERT INTO utilizadores (username, nome, morada, codigo_postal, localidade, pais, telefone, contacto, email, filial, entidade, " &
                                     "particular, agenciaenvialia, codigoclienteenvialia, ups_conta, ups_user, ups_pass, contaterceiros, pagamentodespesasalfandegarias, " &
-                                    "pagamentodespesasalfandegariasconta, operador) SELECT @p1, e.nome, m.morada1, m.codigopostal, m.cidade, m.pais, m.telefone, m.contacto, " &
+                                    "pagamentodespesasalfandegariasconta, pagamentoportes, operador) SELECT @p1, e.nome, m.morada1, m.codigopostal, m.cidade, m.pais, m.telefone, m.contacto, " &
                                     "m.email, e.filial, e.id, e.particular, e.envialiaagencia, e.envialiacodigocliente, e.upsconta, e.upsuser, e.upspass, e.upspagamentoportesconta, " &
-                                    "e.upspagamentodespesasalfandegarias, e.upspagamentodespesasalfandegariasconta, @p2 FROM entidades e " &
+                                    "e.upspagamentodespesasalfandegarias, e.upspagamentodespesasalfandegariasconta, e.upspagamentoportes, @p2 FROM entidades e " &
                                     "LEFT JOIN entidades_moradas m ON m.entidade = e.id AND m.tipo = 'Sede' WHERE e.id = @p0", Entidade, CodigoCliente, Operador) = 0 Then
                             Throw New Exception("Entidade inválida")
                         End If

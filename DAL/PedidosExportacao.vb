@@ -47,7 +47,7 @@ Public Class PedidosExportacao
     ''' <summary>A request for the company's waybills that no request holds yet (none when there are none).</summary>
     Public Sub ExportacaoAutomatica(ByVal Empresa As String)
         EmTransacao(Sub()
-                        Dim cartas = Coluna(Of String)("SELECT cartaporte FROM cartas_porte c WHERE empresa_externa = @p0 AND cartaporte IS NOT NULL " &
+                        Dim cartas = Coluna(Of String)("SELECT cartaporte FROM cartas_porte c WHERE upper(empresa_externa) = upper(@p0) AND cartaporte IS NOT NULL AND estado IS DISTINCT FROM 'Anulada' " &
                                                       "AND NOT EXISTS (SELECT 1 FROM pedidos_exportacao_cartas e WHERE e.cartaporte = c.cartaporte) ORDER BY cartaporte", Empresa)
                         If cartas.Count > 0 Then Criar(New PedidoExportacao With {.Empresa = Empresa, .Operador = "Automático"}, cartas)
                     End Sub)

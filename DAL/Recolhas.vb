@@ -30,6 +30,7 @@ Public Class Recolhas
     Public Sub Inserir(ByVal umaRecolha As Recolha)
         EmTransacao(Sub()
                         If umaRecolha.ID = Guid.Empty Then umaRecolha.ID = Guid.NewGuid()
+                        If umaRecolha.Estafeta Is Nothing Then umaRecolha.Estafeta = CStr(Valor("SELECT estafeta FROM rotas_estafetas WHERE rota = @p0", umaRecolha.Rota))
                         umaRecolha.Numero = InserirEntidade("recolhas", umaRecolha)("numero").ToString()
                         GravarDetalhe(umaRecolha)
                         Historico(umaRecolha.ID, umaRecolha.Operador, "Registo")
@@ -86,6 +87,7 @@ Public Class Recolhas
     End Function
 
     Public Sub RegistarRecolha(ByVal umaRecolha As Recolha)
+        If umaRecolha.DataRecolhaPedida = Date.MinValue Then umaRecolha.DataRecolhaPedida = Now
         Inserir(umaRecolha)
     End Sub
 
@@ -101,7 +103,7 @@ Public Class Recolhas
     End Function
 
     Public Function getRecolhasTransportaPorExportar() As List(Of clsCartas_Porte)
-        Return LerLista(Of clsCartas_Porte)("SELECT * FROM cartas_porte WHERE cartaporterecolha AND NOT coalesce(recolha_exportada, false) ORDER BY data, cartaporte")
+        Return LerLista(Of clsCartas_Porte)("SELECT * FROM cartas_porte WHERE cartaporterecolha AND NOT coalesce(recolha_exportada, false) AND upper(empresa_externa) = 'TRANS' AND estado IS DISTINCT FROM 'Anulada' ORDER BY data, cartaporte")
     End Function
 
     Public Sub RegistarRecolhaExterna(ByVal CartaPorte As clsCartas_Porte)

@@ -14,7 +14,11 @@ Public Class dalCP_Estados
     End Sub
 
     Public Sub Eliminar(ByVal Carta_Porte As Integer, ByVal Serie As String, ByVal Estado As String, ByVal Data As Date, ByVal Operador As String)
-        If Executar("DELETE FROM cp_estados WHERE " & Chave, Carta_Porte, Serie, Estado, Data) = 0 Then Throw New Exception("O estado não foi encontrado.")
+        EmTransacao(Sub()
+                        If Executar("DELETE FROM cp_estados WHERE " & Chave, Carta_Porte, Serie, Estado, Data) = 0 Then Throw New Exception("O estado não foi encontrado.")
+                        Executar("INSERT INTO cartas_porte_logs (carta_porte, operador, descricao) SELECT id, @p2, 'Estado eliminado: ' || @p3 FROM cartas_porte WHERE carta_porte = @p0 AND serie = @p1",
+                                 Carta_Porte, Serie, Operador, Estado)
+                    End Sub)
     End Sub
 
     Public Sub Alterar(ByVal umCP_Estado As clsCP_Estados)

@@ -268,12 +268,12 @@ Partial Public Class dalCartas_Porte
     End Function
 
     Public Function getEstafetaEntregas(ByVal Estafeta As String) As DataTable
-        Return getEstafetaEntregasTodasDia(Estafeta, Today)
+        Return getEstafetaEntregasTodasDia(Estafeta, Nothing)
     End Function
 
-    Public Function getEstafetaEntregasTodasDia(ByVal Estafeta As String, ByVal Data As Date) As DataTable
+    Public Function getEstafetaEntregasTodasDia(ByVal Estafeta As String, ByVal Data As Date?) As DataTable
         Return Tabela(Etiqueta & ", e.estafeta, e.data AS data_entrega, e.estado AS estado_entrega FROM cp_entregas e JOIN cartas_porte c ON c.id = e.cartaporte " &
-                      "WHERE e.estafeta = @p0 AND e.data >= @p1::date AND e.data < @p1::date + 1 ORDER BY e.data", Estafeta, Data)
+                      "WHERE e.estafeta = @p0 AND (@p1::date IS NULL OR e.data::date = @p1::date) ORDER BY e.data", Estafeta, Data)
     End Function
 
     Private Shared Function AvisosZona(ByVal CodigoPostal As String, ByVal Localidade As String, ByVal Pais As String) As List(Of String)

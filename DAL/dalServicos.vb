@@ -231,13 +231,13 @@ Public Class dalServicos
     ' chargeable weight is the larger of its real weight and its volume times the table's conversion (else the
     ' service's); mode V prices each volume, any other the total; the price is the first weight bracket at or
     ' above that weight (past the last, plus the per-kilo price for each kilo more), less the table's discount;
-    ' the fuel surcharge is the service's rate in force today (its latest date not after today); the extra costs
+    ' the fuel surcharge is the service's rate of the month (dated its first day, else the latest before); the extra costs
     ' the table has for the options asked for (COD and insurance as a percentage of their amount) add to the total.
     Friend Shared Function Cotar(Cliente As String, Pais As String, Pacote As String, Peso As Decimal, C As Decimal, L As Decimal, A As Decimal, Volumes As Integer, Pedido As PedidoCotacao) As List(Of CotacaoValor)
         Volumes = Math.Max(Volumes, 1)
         Dim lista As New List(Of CotacaoValor)
         For Each s As DataRow In Tabela("SELECT s.servico, z.zona, COALESCE(h.cliente, '') AS tabela, COALESCE(h.modofaturacao, 'P') AS modo, COALESCE(h.desconto, 0) AS desconto, COALESCE(h.conversao, s.conversao) AS conversao, " &
-                "COALESCE((SELECT t.taxa FROM taxas_combustivel t WHERE t.servico = s.servico AND t.data <= current_date ORDER BY t.data DESC LIMIT 1), 0) AS taxa FROM servicos s" & ZonaPais &
+                "COALESCE((SELECT t.taxa FROM taxas_combustivel t WHERE t.servico = s.servico AND t.data <= date_trunc('month', current_date) ORDER BY t.data DESC LIMIT 1), 0) AS taxa FROM servicos s" & ZonaPais &
                 " LEFT JOIN LATERAL (SELECT * FROM cliente_servico_precos c WHERE c.servico = s.servico AND c.cliente IN (@p1, '') ORDER BY c.cliente DESC LIMIT 1) h ON true WHERE s.ativo ORDER BY 1", Pais, If(Cliente, "")).Rows
             Dim servico = CStr(s("servico")), zona = CStr(s("zona")), t = CStr(s("tabela"))
             Dim cot As New CotacaoValor With {.Servico = servico, .ModoFaturacao = s("modo"), .TabelaGeral = If(t = "", "*", ""), .Extras = New List(Of Extras)}

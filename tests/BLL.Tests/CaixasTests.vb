@@ -72,6 +72,8 @@ Public Class CaixasTests
         l(0).Barcode = Nothing
         bllCaixas.Inserir(l)
         Assert.Equal(2, bllCaixas.Lista(c).Count)
+        bllCaixas.Eliminar(l(0).Caixa)
+        Assert.Equal({l(1).Caixa}, bllCaixas.Lista(c).Select(Function(x) x.Caixa))
     End Sub
 
 End Class

@@ -216,6 +216,7 @@ Public Class CartasPorteBackOfficeTests
         Assert.NotNull(B.getContasUPS())
         B.AuditarVolume(New AuditoriaVolume With {.CartaPorte = cp.CartaPorte, .Peso = 3, .Operador = "op"})
         B.AuditarVolumes({New AuditoriaVolume With {.CartaPorte = cp.CartaPorte, .Peso = 4}}.ToList())
+        Assert.Equal("3.000 4.000", ValorSql("SELECT string_agg(peso::text, ' ' ORDER BY id) FROM cp_auditorias_volume WHERE cartaporte = @p0", cp.CartaPorte))
     End Sub
 
     <Fact>
@@ -224,6 +225,7 @@ Public Class CartasPorteBackOfficeTests
         Dim cp = Carta(Servico:=servico)
         Assert.Contains(B.ListaAbertas(), Function(x) x.CartaPorte = cp.CartaPorte)
         Assert.Equal(1, B.Lista_Em_Falta_Verificar_2("", cp.FilialDestino, Today).Single(Function(x) x.Cliente = cp.Cliente).Numero)
+        Assert.Single(B.Lista_Em_Falta_Verificar(Today, Today, ""), Function(x) x.ID = cp.ID)
         B.RegistarPicagem(cp.CartaPorte, "op")
         Assert.DoesNotContain(B.Lista_Em_Falta_Verificar(Today, Today, ""), Function(x) x.ID = cp.ID)
 

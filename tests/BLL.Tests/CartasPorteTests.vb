@@ -19,6 +19,8 @@ Public Class CartasPorteTests
         Assert.Equal("sede", B.Ver_Filial_AWB(cp.CartaPorte))
         Assert.Equal(1, B.Numero_CP_Abertas(cliente.Username))
         Assert.Equal(cp.CartaPorte, B.Abertas(cliente.Username).Rows(0)("cartaporte"))
+        Assert.Contains(B.Lista(), Function(x) x.ID = cp.ID)
+        Assert.Contains(cp.CartaPorte, B.Historico(Today, Today).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("cartaporte"))))
         Assert.Equal(1, B.Historico(cliente.Username, Today, Today).Rows.Count) : Assert.Empty(B.Historico(cliente.Username, Today, Today, 2, 1).Rows)
         Assert.Equal(cp.ID, B.Lista(New List(Of String) From {cp.CartaPorte}).Single().ID)
         Assert.Equal(cp.ID, B.Pesquisa(New PesquisaCartasPorte With {.Cliente = cliente.Username, .Referencia = cp.ReferenciaCliente}).Single().ID)
@@ -35,6 +37,22 @@ Public Class CartasPorteTests
         Dim cp = NovaCarta(NovoCliente(Sub(u) u.Username = "a0076"), New clsServicos With {.Servico = "B2C"})
         B.Inserir(cp)
         Assert.Equal("CTT19B2C", B.Ficha(cp.Carta_Porte, cp.Serie).Servico)
+    End Sub
+
+    <Fact>
+    Sub ConverterServico_CodigoPostalInternoMantemServico()
+        Dim e As New Entidade With {.Codigo = Chave("E"), .Nome = "E", .Particular = False, .Tipo = TiposEntidade.Potencial, .ContasExternas = New clsCliente, .Servicos = New List(Of clsClienteServico)}
+        Entidades.Gravar(e)
+        Dim c = NovoCliente(Sub(u)
+                                u.ConverterInterno = True : u.Entidade = e.ID
+                            End Sub)
+        Dim cp = NovaCarta(c, NovoServico())
+        cp.NomeRemetente = c.Nome : cp.CodigoPostalDestinatario = Chave("4")
+        bllCodigos_Postais.GravarInternos({New CodigoPostalInterno With {.CodigoPostal = cp.CodigoPostalDestinatario, .Localidade = "PORTO", .Filial = "PRT"}}.ToList())
+        Dim servico = cp.Servico
+        B.Inserir(cp)
+        Dim lida = B.Ficha(cp.ID)
+        Assert.Equal({servico, "sede"}, {lida.Servico, lida.FilialDestino})
     End Sub
 
     <Fact>
@@ -104,6 +122,11 @@ Public Class CartasPorteTests
         Assert.Equal("Fechada", B.Ficha(cp.ID).Estado)
         Assert.Equal(cp.CartaPorte, B.Fecho_Dia(cp.Cliente, Today).Rows.Cast(Of DataRow).Single()("cartaporte"))
         Assert.Contains(cp.CartaPorte, TextoPDF(B.FechoDiaReport(Today, bllUtilizadores.FichaCompleta(cp.Cliente))))
+        Dim est = Chave("E"), ontem = Today.AddDays(-1)
+        B.RegistarEntregas({New RegistoEntrega With {.CartaPorte = cp.CartaPorte, .Estafeta = est, .Data = ontem}}.ToList())
+        Assert.Contains(cp.CartaPorte, TextoPDF(B.getEstafetaEntregas(est)))
+        Assert.Contains(cp.CartaPorte, TextoPDF(B.getEstafetaEntregasTodasDia(est, ontem)))
+        Assert.ThrowsAny(Of Exception)(Sub() B.getEstafetaEntregasTodasDia(est, Today))
     End Sub
 
     <Fact>
@@ -113,6 +136,9 @@ Public Class CartasPorteTests
         Dim avisos = B.getCartasPorteAvisosExtras("C1", "S1", "1000-001", "Lisboa", "PT", "9970-999", "Lajes", "PT", "PKG")
         Assert.StartsWith("Destino: ", avisos.Single())
         Assert.Empty(B.getCartasPorteAvisosRedur("28001", "ES"))
+        Dim k = Chave("R")
+        ValorSql("INSERT INTO avisos_redur VALUES ('ES', @p0, 'Zona Redur ' || @p0)", k)
+        Assert.Equal({"Zona Redur " & k}, B.getCartasPorteAvisosRedur(k & "-9", "es"))
     End Sub
 
 End Class

@@ -53,6 +53,19 @@ Public Class CartasPorteTransportadorasTests
     End Sub
 
     <Fact>
+    Sub UPS_TaxasPeloCliente_ContaUPSPartilhada()
+        Dim k = Chave("K")
+        ValorSql("INSERT INTO contas_ups VALUES (@p0, '2000-002', 'PT')", k)
+        B.ContasUPS = Nothing
+        Assert.Contains(B.getContasUPS(), Function(x) x.Conta = k AndAlso x.CodigoPostal = "2000-002")
+        Dim cp = CartaUPS(Ups(k), NovoServico("UPS"))
+        cp.PagamentoDespesasAlfandegarias = PagamentoPortesTipo.Cliente
+        B.Inserir(cp)
+        Dim lida = B.Ficha(cp.ID)
+        Assert.Equal({k, "2000-002", "PT"}, {lida.PagamentoDespesasAlfandegariasConta, lida.PagamentoDespesasAlfandegariasCodigoPostal, lida.PagamentoDespesasAlfandegariasPais})
+    End Sub
+
+    <Fact>
     Sub Envialia_CTTExpresso_Correos()
         Dim cp = NovaCarta(NovoCliente(Sub(u) u.CodigoClienteEnvialia = "000123"), NovoServico("ENVIA"))
         Assert.Equal("Código da agência não definido!", Erro(Sub() B.Inserir(cp)))
@@ -72,6 +85,7 @@ Public Class CartasPorteTransportadorasTests
         cp = NovaCarta(NovoCliente(), NovoServico("CORRE"), 2)
         B.Inserir(cp)
         Dim volumes = bllCP_Pacotes.Lista(cp.Carta_Porte, cp.Serie)
+        Assert.StartsWith("PQ" & cp.CartaPorte, B.Ficha(cp.ID).Num_Carta_Porte_Ext)
         Assert.All(volumes, Sub(v) Assert.StartsWith("PQ" & cp.CartaPorte, v.BarCode)) : Assert.NotEqual(volumes(0).BarCode, volumes(1).BarCode)
         B.AlterarCorreos(2, cp.Carta_Porte, cp.Serie, "NOVO")
         Assert.Equal("NOVO", bllCP_Pacotes.Ficha(cp.Carta_Porte, cp.Serie, 2).BarCode)

@@ -80,6 +80,8 @@ Public Class CartasPorteValidacaoTests
         Dim cp = C()
         cp.Servico_Ficha = Nothing
         Assert.Equal("Serviço Inválido.", Erro(Sub() B.ValidarCartaPorteServico(cp, u)))
+        cp.Servico_Ficha = New clsServicos
+        Assert.Equal("O serviço está desativado.", Erro(Sub() B.ValidarCartaPorteServico(cp, u)))
         cp.Servico_Ficha = New clsServicos With {.Ativo = True, .Empresa = "TRANS", .Empresa_Servico = "X"}
         cp.EntregaSabado = True : cp.Recolha_Pacotes = 3 : cp.CartaPorteRecolha = True : cp.Data_Recolha = Today : cp.DataEntregaInicial = Today
         B.ValidarCartaPorteServico(cp, u)

@@ -33,6 +33,10 @@ Public Class CodigosPostaisTests
         Assert.Equal({"Faro", "Porto", "Vigo"}, locais(CP.ListaInternosTodos()))
         CP.GravarInternos({novo("Porto", "PRT", Nothing, False)}.ToList())
         Assert.Equal({"Vigo"}, locais(CP.ListaInternosCach()))
+        Dim ativos = CP.ListaInternos()
+        Assert.Equal({"Vigo"}, locais(ativos))
+        Assert.Same(ativos, CP.ListaInternosSemRotaESCach())
+        Assert.Same(CP.ListaInternosGeralSede(), CP.ListaInternosCachGeralSede())
     End Sub
 
 End Class

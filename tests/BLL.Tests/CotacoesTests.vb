@@ -10,8 +10,10 @@ Public Class CotacoesTests
     Public Sub Cotacao_TabelaDoClienteOuGeral()
         Dim pais = Chave("P"), s = ServicosTests.ComPrecos(pais), c = Chave("C")
         ServicosTests.Tabela(s, c, 8, 12, 10, 2)
-        TaxasCombustivel.Inserir(New Date(Date.Today.Year, Date.Today.Month, 1), TaxasCombustivelTests.Taxa(s, 10), "teste", 1.5D)
-        ' Own table: 12 less 10%, fuel 10%, COD 2% of 100; general: 15, fuel 10%, COD 0.
+        Dim mes = New Date(Date.Today.Year, Date.Today.Month, 1)
+        TaxasCombustivel.Inserir(mes, TaxasCombustivelTests.Taxa(s, 10), "teste", 1.5D)
+        TaxasCombustivel.Inserir(mes.AddDays(1), TaxasCombustivelTests.Taxa(s, 50), "teste", 1.5D)
+        ' Own table: 12 less 10%, fuel 10% (the month's, not the 2nd's), COD 2% of 100; general: 15, fuel 10%, COD 0.
         Dim proprio = bllUtilizadores.PedirCotacao(Pedido(c, pais)).Single()
         Assert.Equal({10.8D, 1.08D, 11.88D, 13.88D}, {proprio.Valor, proprio.TaxaCombustivel, proprio.ValorFinal, proprio.ValorTotal})
         Dim geral = bllUtilizadores.PedirCotacao(Pedido(Chave("C"), pais)).Single()

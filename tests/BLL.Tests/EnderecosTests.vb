@@ -19,6 +19,7 @@ Public Class EnderecosTests
         e.Cidade = "Boston"
         En.Alterar(e)
         Assert.Equal("Boston", En.Ficha(u, e.ID_Endereco.Value).Cidade)
+        Assert.Null(En.Ficha("outro", e.ID_Endereco.Value))
         Assert.Equal({"A", "B", "C"}, En.Lista(u).Select(Function(x) x.Codigo))
         En.Eliminar(id, "outro")
         Assert.NotNull(En.Ficha(id))

@@ -26,7 +26,9 @@ Public Class FiliaisRotasTests
         Rotas.Gravar(New Rota With {.Rota = k, .Descricao = "Sul", .Tipo = RotaTipos.Recolha, .Filial = f})
         Assert.Equal("Sul", Rotas.Ficha(k).Descricao)
         Assert.Equal({k}, Rotas.Lista(RotaTipos.Recolha, f).Select(Function(r) r.Rota))
-        Assert.Contains(k & "E", Rotas.Lista(RotaTipos.Entrega).Select(Function(r) r.Rota))
+        Dim ent = Rotas.Lista(RotaTipos.Entrega).Select(Function(r) r.Rota)
+        Assert.Contains(k & "E", ent)
+        Assert.DoesNotContain(k, ent)
         Rotas.Eliminar(k)
         Assert.DoesNotContain(k, Rotas.Lista().Select(Function(r) r.Rota))
     End Sub

@@ -61,6 +61,13 @@ Public Class PackingListsTests
     End Sub
 
     <Fact>
+    Public Sub ModelosEntradaCaixas_SoOsDoTipo()
+        Dim m = Chave("M")
+        Sql("INSERT INTO modelos_logistica VALUES (@p0, 1, 'Entrada'), (@p0 || 'V', 2, 'Validação')", m)
+        Assert.Equal({m}, ModelosLogisticas.getModelosEntradaCaixas(TiposModelosLogistica.EntradaCaixas).Select(Function(x) x.Modelo).Where(Function(x) x.StartsWith(m)))
+    End Sub
+
+    <Fact>
     Public Sub Etiquetas_PDFsComAsCaixas()
         Dim c = LogCliente(), p = LogPosicao(), n = Chave("PL")
         Dim x = LogCaixa(c, "L9", n, p)

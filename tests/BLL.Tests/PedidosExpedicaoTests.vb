@@ -24,6 +24,8 @@ Public Class PedidosExpedicaoTests
         Assert.Equal({"Frágil", "Destino", c}, {f.Observacoes, f.Morada.Nome, f.Cliente.Username})
         Assert.Equal(pe.Numero, Pedidos.getPedidoExpedicaoReferencia(c, pe.Referencia))
         Assert.Contains(Pedidos.Lista(enumPedidoExpedicaoEstado.Pendente, Date.Today, c), Function(y) y.Pedido_Expedicao = pe.Pedido_Expedicao)
+        Assert.Empty(Pedidos.Lista(enumPedidoExpedicaoEstado.Pendente, Date.Today.AddDays(-2), Date.Today.AddDays(-1), c))
+        Assert.Contains(Pedidos.Lista(), Function(y) y.Referencia = pe.Referencia)
         Assert.Equal(pe.Pedido_Expedicao, Pedidos.RegistarCaixa(pe.Pedido_Expedicao, x.Barcode, "CP" & c).Pedido_Expedicao)
         Assert.Equal(1S, Pedidos.Ficha(pe.Pedido_Expedicao).LocalizadorNCaixas.Single().Picadas)
         Pedidos.Finalizar(pe.Pedido_Expedicao, "op")

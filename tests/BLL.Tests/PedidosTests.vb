@@ -43,6 +43,19 @@ Public Class PedidosTests
         Assert.Single(porExportar(True))
         PedidosExportacao.RegistarEnvio(p.Pedido)
         Assert.Empty(porExportar(True).Concat(porExportar(False)))
+        Dim c = Chave("C"), d = c & "D"
+        PedidosExportacao.InserirPedidos(New PedidoExportacao With {.Modelo = 1, .Operador = "op", .CartasPorte = Ls(c, d)})
+        Assert.Equal(2, PedidosExportacao.getPedidosExportacaoPorExportar().Where(Function(x) x.CartasPorte.SequenceEqual({c}) OrElse x.CartasPorte.SequenceEqual({d})).Count)
+    End Sub
+
+    <Fact>
+    Public Sub ExportacaoAutomatica_UmPedidoComAsCartasPorPedirDaEmpresa()
+        Dim emp = Chave("E"), cp = CartaGravada(), an = CartaGravada()
+        Sql("UPDATE cartas_porte SET empresa_externa = @p0, estado = CASE WHEN id::text = @p2 THEN 'Anulada' ELSE estado END WHERE id::text IN (@p1, @p2)", emp, cp.ID, an.ID)
+        For i = 1 To 2
+            PedidosExportacao.ExportacaoAutomatica(emp)
+        Next
+        Assert.Equal({cp.CartaPorte}, PedidosExportacao.getPedidosExportacaoPorExportar().Single(Function(x) x.Empresa = emp).CartasPorte)
     End Sub
 
 End Class

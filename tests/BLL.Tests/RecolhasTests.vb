@@ -4,6 +4,14 @@ Friend Module TestesF
     Function Ls(Of T)(ParamArray x() As T) As List(Of T)
         Return x.ToList()
     End Function
+    Sub Sql(texto As String, ParamArray v() As Object)
+        Using c As New Npgsql.NpgsqlConnection(Configuration.ConfigurationManager.ConnectionStrings("Transportes").ConnectionString)
+            c.Open()
+            Dim cmd As New Npgsql.NpgsqlCommand(texto, c)
+            For i = 0 To v.Length - 1 : cmd.Parameters.AddWithValue("p" & i, v(i)) : Next
+            cmd.ExecuteNonQuery()
+        End Using
+    End Sub
 End Module
 
 Public Class RecolhasTests
@@ -33,6 +41,7 @@ Public Class RecolhasTests
         Assert.Equal({1, 1, 1, 1, 0}, {Recolhas.Lista(f, rc, "EMP"), Recolhas.Lista(f, rc, Today), Recolhas.Lista(f, rc, "", Today, Today),
             Recolhas.Lista(r.Cliente, Today, Today), Recolhas.Lista(f, RecolhaTipos.Entrega)}.Select(Function(l) l.Count))
         Assert.True(Recolhas.NumeroRecolhasPendentes() > 0)
+        Assert.Contains("CX", Recolhas.getTiposVolume().Select(Function(v) v.Tipo))
         Recolhas.AlterarEstado(r.ID, "op", "Desistiu", RecolhaEstados.Anulada)
         Assert.Empty(Recolhas.Lista(f, rc))
     End Sub
@@ -61,6 +70,10 @@ Public Class RecolhasTests
         Dim l = Recolhas.Lista(Ls(r.Numero, r2.Numero), "op")
         Assert.Equal((True, RecolhaEstados.Recolhida, "OUTRA", True), (l(0).Lida, l(0).Estado, l(1).Filial, l(1).DataLeitura.HasValue))
         Assert.Equal(r2.ID, Recolhas.getEstafetaRecolhas(outro).Single().ID)
+        Dim r3 = Nova()
+        r3.Rota = r2.Rota
+        Recolhas.Inserir(r3)
+        Assert.Equal(est, Recolhas.Ficha(r3.ID).Estafeta)
     End Sub
 
     <Fact>
@@ -71,9 +84,16 @@ Public Class RecolhasTests
             passo.Item2()
         Next
         Recolhas.RegistarRecolha(r)
-        Assert.Equal(2, Recolhas.Ficha(r.Numero).NCaixasMarcadas)
-        Dim cp = CartaGravada()
+        r = Recolhas.Ficha(r.Numero)
+        Assert.Equal((2, Today), (r.NCaixasMarcadas, r.DataRecolhaPedida.Date))
+        Dim cp = CartaGravada(), n = CartaGravada()
+        Sql("UPDATE cartas_porte SET cartaporterecolha = true, empresa_externa = 'TRANS' WHERE id::text IN (@p0, @p1)", cp.ID, n.ID)
+        Sql("UPDATE cartas_porte SET estado = 'Anulada' WHERE id::text = @p0", n.ID)
+        Dim porExportar = Function() Recolhas.getRecolhasTransportaPorExportar().Select(Function(x) x.CartaPorte)
+        Assert.Contains(cp.CartaPorte, porExportar())
+        Assert.DoesNotContain(n.CartaPorte, porExportar())
         Recolhas.RegistarRecolhaExterna(cp)
+        Assert.DoesNotContain(cp.CartaPorte, porExportar())
         Assert.True(bllCartas_Porte.Ficha(cp.Carta_Porte, cp.Serie).Recolha_Exportada)
     End Sub
 

@@ -39,13 +39,18 @@ Public Class ReferenciasTests
     <Fact>
     Public Sub Estados_CRUD_Listas()
         Dim e = Chave("ES")
+        bllEstados.Inserir(New clsEstados With {.Estado = e & "I", .Interno = True})
         Ciclo(GetType(bllEstados), New clsEstados With {.Estado = e, .Descricao = "Ausente", .PDA = True, .TipoIncidencia = TiposIncidencia.Entrega},
             Sub(x)
                 Assert.Contains(bllEstados.ListaPDAs(), Function(y) y.Estado = e)
+                Assert.DoesNotContain(bllEstados.ListaPDAs(), Function(y) y.Estado = e & "I")
+                Assert.DoesNotContain(bllEstados.ListaIncidencias(TiposIncidencia.Recolha), Function(y) y.Estado = e)
+                Assert.Contains(bllEstados.ListaEstadosInternos(), Function(y) y.Estado = e & "I")
                 Assert.Contains(bllEstados.ListaIncidencias(TiposIncidencia.Entrega), Function(y) y.Estado = e AndAlso y.Descricao = "Ausente")
                 Assert.DoesNotContain(bllEstados.ListaEstadosInternos(), Function(y) y.Estado = e)
                 x.Interno = True
             End Sub, e)
+        bllEstados.Eliminar(e & "I")
     End Sub
 
     <Fact>
@@ -126,6 +131,7 @@ Public Class ReferenciasTests
         Ciclo(GetType(bllEmpresa_Servicos), New clsEmpresa_Servicos With {.Empresa = e, .Servico = "S1", .Descricao = "Normal"},
             Sub(x)
                 Assert.Empty(bllEmpresas.getEmpresaServicosSeguimento(e))
+                Assert.Empty(bllEmpresa_Servicos.Lista(e & "X"))
                 x.Seguimento = True
             End Sub, e, "S1")
     End Sub
@@ -134,11 +140,14 @@ Public Class ReferenciasTests
     Public Sub ListaAtivasTodas_ComecaPorTodas()
         Dim e = Chave("E")
         bllEmpresas.Inserir(New clsEmpresas With {.Empresa = e, .Nome = "Empresa " & e, .Ativo = True})
+        bllEmpresas.Inserir(New clsEmpresas With {.Empresa = e & "X", .Nome = "Inativa"})
         Dim lista = bllEmpresas.ListaAtivasTodas()
+        Assert.DoesNotContain(lista, Function(x) x.Empresa = e & "X")
         Assert.Equal("", lista(0).Empresa)
         Assert.Equal("Todas", lista(0).Nome)
         Assert.Contains(lista.Skip(1), Function(x) x.Empresa = e)
         bllEmpresas.Eliminar(e)
+        bllEmpresas.Eliminar(e & "X")
     End Sub
 
 End Class

@@ -28,6 +28,7 @@ Public Class ServicosTests
         bllServicos.Alterar(f)
         Assert.Equal(30D, bllServicos.Ficha(s).Peso_Max)
         Assert.Equal(s, bllServicos.Lista("E" & s).Single().Servico)
+        Assert.Contains(bllServicos.Lista(), Function(x) x.Servico = s)
         Assert.Contains(bllServicos.Lista_2(), Function(x) x.Servico = s)
         Assert.DoesNotContain(bllServicos.ListaAtivos(), Function(x) x.Servico = s)
         Assert.Equal(f.Descricao, bllServicos.Pesquisa_Nome(s).Descricao)
@@ -73,6 +74,24 @@ Public Class ServicosTests
         Dim r = bllServicos.ver_Precos("", pais, "CX", 3, 50, 40, 30, 1).Rows(0)
         Assert.Equal(19D, r("Valor"))
         Assert.Equal("*", r("TabelaGeral"))
+    End Sub
+
+    <Fact>
+    Public Sub Volumetria_DaCartaGravada()
+        Dim cp = CartaGravada(n:=2)
+        bllServicos.gravarServicoClientePesosECustosAdicionaisPrecos(New ClienteServicoPrecos With {.Servico = cp.Servico, .Cliente = cp.Cliente, .Conversao = 0.0003D}, "teste")
+        Assert.Equal(0.0003D, bllServicos.VolumetriaServicos(cp.Cliente, cp.Servico).Single().Conversao)
+        bllServicos.UpdateValorVolumetria(12.5D, cp.CartaPorte, 9)
+        bllServicos.UpdateValorPesoCPPacotes(cp.Serie, cp.Carta_Porte, 9)
+        Dim f = bllCartas_Porte.Ficha(cp.Carta_Porte, cp.Serie)
+        Assert.Equal(9D, f.Total_Kgs)
+        Assert.Equal({4.5D, 4.5D}, f.Pacotes.Select(Function(p) p.Peso))
+        Using c As New Npgsql.NpgsqlConnection(Configuration.ConfigurationManager.ConnectionStrings("Transportes").ConnectionString)
+            c.Open()
+            Dim cmd As New Npgsql.NpgsqlCommand("SELECT volumetria FROM cartas_porte WHERE cartaporte = @p0", c)
+            cmd.Parameters.AddWithValue("p0", cp.CartaPorte)
+            Assert.Equal(12.5D, cmd.ExecuteScalar())
+        End Using
     End Sub
 
     <Fact>

@@ -17,6 +17,12 @@ Public Class TaxasCombustivelTests
         Assert.Contains(TaxasCombustivel.Lista(), Function(x) x.Servico = s)
         TaxasCombustivel.Eliminar(d, "teste")
         Assert.Null(TaxasCombustivel.getTaxasCombustiveleReferenciaGasoleoData(d))
+        d = TaxasCombustivel.getTaxasCombustivelDatas().Max(Function(x) x.Data).AddMonths(1)
+        TaxasCombustivel.Inserir(d, Taxa(s, 3), "teste", 1.7D)
+        Assert.Equal(3D, TaxasCombustivel.getUltimasTaxasCombustivelData().Single().Taxa)
+        Dim g = TaxasCombustivel.getUltimasTaxasCombustiveleReferenciaGasoleoData()
+        Assert.Equal((d, 1.7D), (g.Data, g.Valor))
+        TaxasCombustivel.Eliminar(d, "teste")
     End Sub
 
     <Fact>

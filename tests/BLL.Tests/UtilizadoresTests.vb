@@ -92,6 +92,7 @@ Public Class UtilizadoresTests
         Assert.True(Ut.Alterar_Password(u.Username, "um", "tres"))
         Assert.NotNull(Ut.Login(u.Username, "tres"))
         Assert.False(Ut.verSeAcessoNegadoCE(u.Username))
+        Assert.Equal("52-62-78-31-56-68-0F-41-79-E0-0C-CF-55-3C-3A-7F-F0-69-DE-E0", Ut.PasswordHash("um"))
     End Sub
 
     <Fact>
@@ -132,12 +133,17 @@ Public Class UtilizadoresTests
         u.Conta_Faturacao = Chave("CF") : u.FaturacaoConsolidada = True
         Ut.Inserir(u)
         Dim o = Novo()
-        o.Filial = u.Filial : o.Cargo = "OPER"
+        o.Filial = u.Filial : o.Cargo = "OPER" : o.AcessoNegadoCE = True
         Ut.Inserir(o)
-        Dim d = Today
-        Assert.Equal(0, Ut.getHistoricoCartasPorte(u.Username, d, d).Rows.Count)
-        Assert.Empty(Ut.getHistoricoCartasPorte2(u.Username, d, d))
-        Assert.Equal(0, Ut.getHistoricoRecolhas(u.Username, d, d).Rows.Count)
+        Assert.True(Ut.verSeAcessoNegadoCE(o.Username))
+        Dim d = Today, cp = CartaGravada(), c = cp.Cliente
+        Dim r = New Recolha With {.Filial = "sede", .Cliente = c, .Empresa = "EMP", .DataRecolhaPedida = Now, .MoradaRecolha = New clsMorada With {.Nome = "A", .Morada1 = "R", .CodigoPostal = "1000", .Cidade = "Lisboa", .Pais = "PT"},
+            .Volumes = Ls(New RecolhaVolume With {.Tipo = "CX", .Peso = 1, .Volumes = 1})}
+        Recolhas.Inserir(r)
+        Assert.Equal(cp.CartaPorte, Ut.getHistoricoCartasPorte(c, d, d).Rows.Cast(Of DataRow).Single()("cartaporte"))
+        Assert.Equal((cp.Carta_Porte, cp.Serie), Ut.getHistoricoCartasPorte2(c, d, d).Select(Function(h) (h.Carta_Porte, h.Serie)).Single())
+        Assert.Empty(Ut.getHistoricoCartasPorte2(c, d.AddDays(1), d.AddDays(1)))
+        Assert.Equal(r.Numero, Ut.getHistoricoRecolhas(c, d, d).Rows.Cast(Of DataRow).Single()("numero"))
         Assert.Equal(u.Nome, Ut.Pesquisa_Nome(u.Username).Descricao)
         Assert.Equal(u.Username, Ut.Pesquisa_Nome_Conta_Faturacao(u.Conta_Faturacao).Codigo)
         Assert.Equal({u.Username}, Ut.ListaClientesFilia(u.Filial))

@@ -12,6 +12,8 @@ Public Class ViaturasTests
         Viaturas.Eliminar(m)
         Assert.Null(Viaturas.Ficha(m))
         Assert.Contains("Revisão", Viaturas.getTiposManutencao())
+        Sql("INSERT INTO postos_abastecimento (nome) VALUES (@p0)", m)
+        Assert.Contains(m, Viaturas.ListaPostosAbastecimento().Select(Function(p) p.Nome))
     End Sub
 
     <Fact>
