@@ -216,7 +216,7 @@ Public Class CartasPorteBackOfficeTests
         Assert.NotNull(B.getContasUPS())
         B.AuditarVolume(New AuditoriaVolume With {.CartaPorte = cp.CartaPorte, .Peso = 3, .Operador = "op"})
         B.AuditarVolumes({New AuditoriaVolume With {.CartaPorte = cp.CartaPorte, .Peso = 4}}.ToList())
-        Assert.Equal("3.000 4.000", ValorSql("SELECT string_agg(peso::text, ' ' ORDER BY id) FROM cp_auditorias_volume WHERE cartaporte = @p0", cp.CartaPorte))
+        Assert.Equal("3.000 4.000", Sql("SELECT string_agg(peso::text, ' ' ORDER BY id) FROM cp_auditorias_volume WHERE cartaporte = @p0", cp.CartaPorte))
     End Sub
 
     <Fact>

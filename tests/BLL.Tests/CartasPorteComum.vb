@@ -29,20 +29,6 @@ Public Module CartasPorteComum
         Return cp
     End Function
 
-    Public Function Erro(ByVal acao As Action) As String
-        Return Assert.ThrowsAny(Of Exception)(acao).Message
-    End Function
-
-    ''' <summary>Plain SQL for rows other systems feed, or rows no BLL member reads back: the first cell.</summary>
-    Public Function ValorSql(ByVal texto As String, ParamArray v() As Object) As Object
-        Using c As New Npgsql.NpgsqlConnection(Configuration.ConfigurationManager.ConnectionStrings("Transportes").ConnectionString)
-            c.Open()
-            Dim cmd As New Npgsql.NpgsqlCommand(texto, c)
-            For i = 0 To v.Length - 1 : cmd.Parameters.AddWithValue("p" & i, v(i)) : Next
-            Return cmd.ExecuteScalar()
-        End Using
-    End Function
-
     ''' <summary>An in-house note stored through bllCartas_Porte.Inserir, read back.</summary>
     Public Function CartaGravada(Optional ByVal Cliente As clsUtilizadores = Nothing, Optional ByVal n As Integer = 1) As clsCartas_Porte
         Dim cp = NovaCarta(If(Cliente, NovoCliente()), NovoServico(), n)

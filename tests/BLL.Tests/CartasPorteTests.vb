@@ -137,7 +137,7 @@ Public Class CartasPorteTests
         Assert.StartsWith("Destino: ", avisos.Single())
         Assert.Empty(B.getCartasPorteAvisosRedur("28001", "ES"))
         Dim k = Chave("R")
-        ValorSql("INSERT INTO avisos_redur VALUES ('ES', @p0, 'Zona Redur ' || @p0)", k)
+        Sql("INSERT INTO avisos_redur VALUES ('ES', @p0, 'Zona Redur ' || @p0)", k)
         Assert.Equal({"Zona Redur " & k}, B.getCartasPorteAvisosRedur(k & "-9", "es"))
     End Sub
 

@@ -55,7 +55,7 @@ Public Class CartasPorteTransportadorasTests
     <Fact>
     Sub UPS_TaxasPeloCliente_ContaUPSPartilhada()
         Dim k = Chave("K")
-        ValorSql("INSERT INTO contas_ups VALUES (@p0, '2000-002', 'PT')", k)
+        Sql("INSERT INTO contas_ups VALUES (@p0, '2000-002', 'PT')", k)
         B.ContasUPS = Nothing
         Assert.Contains(B.getContasUPS(), Function(x) x.Conta = k AndAlso x.CodigoPostal = "2000-002")
         Dim cp = CartaUPS(Ups(k), NovoServico("UPS"))

@@ -27,4 +27,19 @@ Public Module Comum
         Return texto
     End Function
 
+    ''' <summary>The message of the exception the action throws.</summary>
+    Public Function Erro(ByVal acao As Action) As String
+        Return Assert.ThrowsAny(Of Exception)(acao).Message
+    End Function
+
+    ''' <summary>Plain SQL for rows other systems feed, or rows no BLL member reads back: the first cell.</summary>
+    Public Function Sql(ByVal texto As String, ParamArray v() As Object) As Object
+        Using c As New Npgsql.NpgsqlConnection(Configuration.ConfigurationManager.ConnectionStrings("Transportes").ConnectionString)
+            c.Open()
+            Dim cmd As New Npgsql.NpgsqlCommand(texto, c)
+            For i = 0 To v.Length - 1 : cmd.Parameters.AddWithValue("p" & i, v(i)) : Next
+            Return cmd.ExecuteScalar()
+        End Using
+    End Function
+
 End Module

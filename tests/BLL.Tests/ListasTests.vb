@@ -1,14 +1,5 @@
 Public Class ListasTests
 
-    Private Shared Sub Sql(texto As String, valor As String)
-        Using c As New Npgsql.NpgsqlConnection(Configuration.ConfigurationManager.ConnectionStrings("Transportes").ConnectionString)
-            c.Open()
-            Dim cmd As New Npgsql.NpgsqlCommand(texto, c)
-            cmd.Parameters.AddWithValue("p0", valor)
-            cmd.ExecuteNonQuery()
-        End Using
-    End Sub
-
     <Fact>
     Public Sub ListasSoDeLeitura_DevolvemAsLinhasDaBase()
         Assert.Contains("Sim", Opcoes.Lista().Select(Function(o) o.Descricao))

@@ -4,14 +4,6 @@ Friend Module TestesF
     Function Ls(Of T)(ParamArray x() As T) As List(Of T)
         Return x.ToList()
     End Function
-    Sub Sql(texto As String, ParamArray v() As Object)
-        Using c As New Npgsql.NpgsqlConnection(Configuration.ConfigurationManager.ConnectionStrings("Transportes").ConnectionString)
-            c.Open()
-            Dim cmd As New Npgsql.NpgsqlCommand(texto, c)
-            For i = 0 To v.Length - 1 : cmd.Parameters.AddWithValue("p" & i, v(i)) : Next
-            cmd.ExecuteNonQuery()
-        End Using
-    End Sub
 End Module
 
 Public Class RecolhasTests

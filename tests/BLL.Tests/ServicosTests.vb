@@ -86,12 +86,7 @@ Public Class ServicosTests
         Dim f = bllCartas_Porte.Ficha(cp.Carta_Porte, cp.Serie)
         Assert.Equal(9D, f.Total_Kgs)
         Assert.Equal({4.5D, 4.5D}, f.Pacotes.Select(Function(p) p.Peso))
-        Using c As New Npgsql.NpgsqlConnection(Configuration.ConfigurationManager.ConnectionStrings("Transportes").ConnectionString)
-            c.Open()
-            Dim cmd As New Npgsql.NpgsqlCommand("SELECT volumetria FROM cartas_porte WHERE cartaporte = @p0", c)
-            cmd.Parameters.AddWithValue("p0", cp.CartaPorte)
-            Assert.Equal(12.5D, cmd.ExecuteScalar())
-        End Using
+        Assert.Equal(12.5D, Sql("SELECT volumetria FROM cartas_porte WHERE cartaporte = @p0", cp.CartaPorte))
     End Sub
 
     <Fact>
