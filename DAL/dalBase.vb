@@ -87,7 +87,7 @@ Public MustInherit Class dalBase
     End Function
 
     Protected Shared Function LerLista(Of T As New)(ByVal sql As String, ParamArray parametros() As Object) As List(Of T)
-        Return Tabela(sql, parametros).Rows.Cast(Of DataRow).Select(Function(r) Mapear(Of T)(r)).ToList()
+        Return Mapear(Of T)(Tabela(sql, parametros))
     End Function
 
     ''' <summary>The first row as an entity, or Nothing when there is none.</summary>
@@ -111,6 +111,11 @@ Public MustInherit Class dalBase
             prop.SetValue(entidade, Converter(linha(prop.Name), prop.PropertyType))
         Next
         Return entidade
+    End Function
+
+    ''' <summary>Every row of the table as an entity.</summary>
+    Public Shared Function Mapear(Of T As New)(ByVal dt As DataTable) As List(Of T)
+        Return dt.Rows.Cast(Of DataRow).Select(Function(r) Mapear(Of T)(r)).ToList()
     End Function
 
     Public Shared Function Converter(ByVal valor As Object, ByVal tipo As Type) As Object

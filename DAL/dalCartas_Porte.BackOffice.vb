@@ -59,16 +59,12 @@ Partial Public Class dalCartas_Porte
         Return Tabela(BOSqlDAC & " AND d.envio IS NULL AND (NOT @p1 OR NOT coalesce(d.assinado, false)) AND " & BOEmpresa(0) & " ORDER BY cp.cliente, cp.data", Empresa, FaltaAssinatura)
     End Function
 
-    Private Shared Function BOMapa(Of T As New)(ByVal dt As DataTable) As List(Of T)
-        Return dt.Rows.Cast(Of DataRow).Select(Function(r) Mapear(Of T)(r)).ToList()
-    End Function
-
     Public Function getCartasPorteCOD() As DataTable
         Return BOCODs(Nothing, False)
     End Function
 
     Public Function Ver_Cartas_Portes_CODs_Abertas(ByVal Empresa As String) As List(Of clsCliente_Carta_Porte_CODs)
-        Return BOMapa(Of clsCliente_Carta_Porte_CODs)(BOCODs(Empresa, False))
+        Return Mapear(Of clsCliente_Carta_Porte_CODs)(BOCODs(Empresa, False))
     End Function
 
     Public Function Ver_Cartas_Portes_CODs_Abertas_Exportar(ByVal Empresa As String) As DataTable
@@ -76,7 +72,7 @@ Partial Public Class dalCartas_Porte
     End Function
 
     Public Function Ver_Cartas_Portes_CODs_Falta_Assinatura(ByVal Empresa As String) As List(Of clsCliente_Carta_Porte_CODs)
-        Return BOMapa(Of clsCliente_Carta_Porte_CODs)(BOCODs(Empresa, True))
+        Return Mapear(Of clsCliente_Carta_Porte_CODs)(BOCODs(Empresa, True))
     End Function
 
     Public Function Ver_Cartas_Portes_CODs_Falta_Assinatura_Exportar(ByVal Empresa As String) As DataTable
@@ -88,7 +84,7 @@ Partial Public Class dalCartas_Porte
     End Function
 
     Public Function Ver_Cartas_Portes_DACs_Abertas(ByVal Empresa As String) As List(Of clsCliente_Carta_Porte_DACs)
-        Return BOMapa(Of clsCliente_Carta_Porte_DACs)(BODACs(Empresa, False))
+        Return Mapear(Of clsCliente_Carta_Porte_DACs)(BODACs(Empresa, False))
     End Function
 
     Public Function Ver_Cartas_Portes_DACs_Abertas_Exportar(ByVal Empresa As String) As DataTable
@@ -96,7 +92,7 @@ Partial Public Class dalCartas_Porte
     End Function
 
     Public Function Ver_Cartas_Portes_DACs_Falta_Assinatura(ByVal Empresa As String) As List(Of clsCliente_Carta_Porte_DACs)
-        Return BOMapa(Of clsCliente_Carta_Porte_DACs)(BODACs(Empresa, True))
+        Return Mapear(Of clsCliente_Carta_Porte_DACs)(BODACs(Empresa, True))
     End Function
 
     Public Function Ver_Cartas_Portes_DACs_Cartas(ByVal ID As Guid) As DataTable
