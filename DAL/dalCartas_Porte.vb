@@ -63,7 +63,7 @@ Partial Public Class dalCartas_Porte
         EmTransacao(Sub()
                         If String.IsNullOrEmpty(umaCarta_Porte.Serie) Then getNextNumber(umaCarta_Porte)
                         Validar(umaCarta_Porte)
-                        umaCarta_Porte.CartaPorte = umaCarta_Porte.Serie & umaCarta_Porte.Carta_Porte
+                        If String.IsNullOrEmpty(umaCarta_Porte.CartaPorte) Then umaCarta_Porte.CartaPorte = umaCarta_Porte.Serie & umaCarta_Porte.Carta_Porte
                         If umaCarta_Porte.Pacotes Is Nothing Then umaCarta_Porte.Pacotes = New List(Of clsCP_Pacotes)
                         If umaCarta_Porte.Data = Date.MinValue Then umaCarta_Porte.Data = Now
                         If String.IsNullOrEmpty(umaCarta_Porte.Estado) Then umaCarta_Porte.Estado = "Aberta"

@@ -26,6 +26,15 @@ Public Class PedidosTests
         PedidosCartaPorte.RegistarErros(Ls(dois))
         Assert.DoesNotContain(PedidosCartaPorte.ListaPendentes(), Function(x) x.Pedido = dois.Pedido)
         Assert.Equal(dois.Erro, PedidosCartaPorte.ListaPendentesEmErro().Single(Function(x) x.Pedido = dois.Pedido).Erro)
+        Dim zero = Pedido(Chave("P", 2) & "0" & New Random().Next(1000, 9999))
+        Dim carta = NovaCarta(NovoCliente(), NovoServico())
+        zero.Cliente = carta.Cliente : zero.Servico = carta.Servico : zero.TipoPacote = carta.Tipo_Pacote : zero.DescricaoVolumes = "Caixa" : zero.Altura = 20
+        zero.MoradaRemetente = New clsMorada With {.Nome = "R", .Morada1 = "Rua 1", .CodigoPostal = "1000-001", .Cidade = "Lisboa", .Pais = "PT"}
+        zero.MoradaDestinatario = New clsMorada With {.Nome = "D", .Telefone = "910 000 000", .Morada1 = "Rua 2", .CodigoPostal = "4000-001", .Cidade = "Porto", .Pais = "PT"}
+        PedidosCartaPorte.Inserir(zero)
+        bllCartas_Porte.InserirManual(PedidosCartaPorte.ConverterPedidoCartaPorte(zero))
+        Assert.Equal(zero.CartaPorte, bllCartas_Porte.Ficha(CInt(Right(zero.CartaPorte, 5)), Left(zero.CartaPorte, 3)).CartaPorte)
+        Assert.DoesNotContain(PedidosCartaPorte.ListaPendentes(), Function(x) x.Pedido = zero.Pedido)
     End Sub
 
     <Fact>
