@@ -26,6 +26,7 @@ Public Class dalCaixas
         If umCaixa.Caixa = Guid.Empty Then umCaixa.Caixa = Guid.NewGuid()
         If String.IsNullOrEmpty(umCaixa.Barcode) Then umCaixa.Barcode = umCaixa.Caixa.ToString()
         Executar("INSERT INTO caixas (caixa, barcode, cliente, localizador, packinglist, pedidocliente, posicao) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6)", Valores(umCaixa))
+        Executar("INSERT INTO packinglists (packinglist, cliente) VALUES (@p0, @p1) ON CONFLICT DO NOTHING", umCaixa.PackingList, umCaixa.Cliente)
     End Sub
 
     Public Sub Alterar(ByVal umCaixa As clsCaixa)

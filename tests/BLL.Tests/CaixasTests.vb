@@ -28,7 +28,7 @@ Public Class CaixasTests
     <Fact>
     Public Sub Caixa_InsereLeMoveePicaEElimina()
         Dim c = LogCliente(), p1 = LogPosicao(), p2 = LogPosicao()
-        Dim x = LogCaixa(c, "L1", "PL1", p1)
+        Dim x = LogCaixa(c, "L1", "PLX", p1)
         bllCaixas.Inserir(x)
         x.Localizador = "L2" : x.PedidoCliente = "E1"
         bllCaixas.Alterar(x)
@@ -39,7 +39,7 @@ Public Class CaixasTests
         Assert.Equal(p2, bllCaixas.CaixaLocalizadorPosicoes(x.Barcode).Single().Posicao_Logistica)
         Assert.Single(bllCaixas.Lista(c, p2))
         Assert.Equal({"L2"}, bllCaixas.getClienteLocalizadores(c))
-        Assert.Equal({"PL1"}, bllCaixas.getClientePackingLists(c))
+        Assert.Equal({"PLX"}, bllCaixas.getClientePackingLists(c))
         Assert.Equal(1, bllCaixas.getClientesLocalizadorCaixas(c, Pesquisa:="l2").Single().NCaixas)
         bllCaixas.PicarCaixa(x.Barcode)
         bllCaixas.saveBarcodePedidoCliente(c, New List(Of BarCodePedidoCliente) From {New BarCodePedidoCliente With {.Barcode = x.Barcode, .PedidoCliente = "E2"}})

@@ -16,6 +16,12 @@ Public Class PackingListsTests
         Dim r = bllCaixas.ValidaPackingList(c, New List(Of PackingListCaixas) From {PL(n, "A", 10, "C", 1)}).Single().Localizadores
         Assert.Equal({"A", "C", "B"}, r.Select(Function(x) x.Localizador))
         Assert.Equal({3S, 0S, 1S}, r.Select(Function(x) x.Picadas))
+        bllCaixas.InserirCaixaBarcode(n, p, caixas(4).Barcode)
+        bllCaixas.InserirCaixaBarcode(n, p, "N" & n)
+        bllCaixas.FinalizarPackingList(n, "FIM")
+        Dim ns = bllCaixas.getPackingListNotSend(c).Single()
+        Assert.Equal((n, 6), (ns.PackingList, ns.Barcodes.Count))
+        Assert.Contains("N" & n, ns.Barcodes)
     End Sub
 
     <Fact>
