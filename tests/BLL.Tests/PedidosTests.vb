@@ -27,8 +27,7 @@ Public Class PedidosTests
         Assert.DoesNotContain(PedidosCartaPorte.ListaPendentes(), Function(x) x.Pedido = dois.Pedido)
         Assert.Equal(dois.Erro, PedidosCartaPorte.ListaPendentesEmErro().Single(Function(x) x.Pedido = dois.Pedido).Erro)
         Dim zero = Pedido(Chave("P", 2) & "0" & New Random().Next(1000, 9999))
-        Dim carta = NovaCarta(NovoCliente(), NovoServico())
-        zero.Cliente = carta.Cliente : zero.Servico = carta.Servico : zero.TipoPacote = carta.Tipo_Pacote : zero.DescricaoVolumes = "Caixa" : zero.Altura = 20
+        zero.Cliente = NovoCliente().Username : zero.Servico = NovoServico().Servico : zero.TipoPacote = "PKG" : zero.DescricaoVolumes = "Caixa" : zero.Altura = 20
         zero.MoradaRemetente = New clsMorada With {.Nome = "R", .Morada1 = "Rua 1", .CodigoPostal = "1000-001", .Cidade = "Lisboa", .Pais = "PT"}
         zero.MoradaDestinatario = New clsMorada With {.Nome = "D", .Telefone = "910 000 000", .Morada1 = "Rua 2", .CodigoPostal = "4000-001", .Cidade = "Porto", .Pais = "PT"}
         PedidosCartaPorte.Inserir(zero)
