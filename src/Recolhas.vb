@@ -162,8 +162,8 @@ Public Class Recolhas
 
     Shared Function GerarGuiaEstafetaRecolhas(ByVal Estafeta As String, ByVal Dia As Date, ByVal Nome As String) As Classes.EtiquetaPDFReturn
         ' The courier's sheet is built from the pickups that Lista returns for that courier and
-        ' day.
-        Return TransReports.Gerar.GerarGuiaEstafetaRecolhas(Nome, Dia, Lista(Estafeta, Dia, True))
+        ' day, which are marked as read.
+        Return TransReports.Gerar.GerarGuiaEstafetaRecolhas(Nome, Dia, Lista(Estafeta, Dia, Nome, True))
     End Function
 
     Shared Sub RegistarRecolhaAlteracaoEstafeta(ByVal Recolha As Guid, ByVal Estafeta As String, ByVal Operador As String)
