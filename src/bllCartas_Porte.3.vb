@@ -76,8 +76,8 @@ Partial Public Class bllCartas_Porte
             Dim umTotalLargura As Decimal = CType(umaCarta_Porte.Pacotes.Sum(Function(x) Convert.ToSingle(x.Largura)), Decimal)
             Dim umTotalAltura As Decimal = CType(umaCarta_Porte.Pacotes.Sum(Function(x) Convert.ToSingle(x.Altura)), Decimal)
 
-            If umaCarta_Porte.Data.Day() >= 1 AndAlso umaCarta_Porte.Data.Day() <= 8 AndAlso
-                umaCarta_Porte.Data.Day() >= 17 AndAlso umaCarta_Porte.Data.Day() <= 24 Then
+            If (umaCarta_Porte.Data.Day() >= 1 AndAlso umaCarta_Porte.Data.Day() <= 8) OrElse
+                (umaCarta_Porte.Data.Day() >= 17 AndAlso umaCarta_Porte.Data.Day() <= 24) Then
 
                 If umaCarta_Porte.Servico.ToLower = "eurosaver" AndAlso umUtilizador.UPS_Conta <> "Y5523Y" AndAlso
                     umUtilizador.UPS_Conta <> "Y6W565" AndAlso
@@ -335,9 +335,9 @@ Partial Public Class bllCartas_Porte
             Dim umTotalLargura As Decimal = CType(umaCarta_Porte.Pacotes.Sum(Function(x) Convert.ToSingle(x.Largura)), Decimal)
             Dim umTotalAltura As Decimal = CType(umaCarta_Porte.Pacotes.Sum(Function(x) Convert.ToSingle(x.Altura)), Decimal)
 
-            ' Euroexpress on 1A559W moves to 4778V7 for every destination outside GB, SF, WL and
-            ' IC, with no weight or size test.
-            If umaCarta_Porte.Servico.ToLower = "euroexpress" AndAlso umUtilizador.UPS_Conta = "1A559W" AndAlso Not {"GB", "SF", "WL", "IC"}.Contains(umaCarta_Porte.PaisDestinatario.ToUpper) Then
+            ' Euroexpress on 1A559W moves to 4778V7 for GB, SF, WL and IC, with no weight or size
+            ' test.
+            If umaCarta_Porte.Servico.ToLower = "euroexpress" AndAlso umUtilizador.UPS_Conta = "1A559W" AndAlso {"GB", "SF", "WL", "IC"}.Contains(umaCarta_Porte.PaisDestinatario.ToUpper) Then
                 umUtilizador.UPS_Conta = "4778V7"
                 umaCarta_Porte.ContaTerceiros = "4778V7"
 

@@ -42,6 +42,13 @@ Public Class CartasPorteTransportadorasTests
         cp = CartaUPS(Ups("1A559W"), NovoServico("UPS", "femastandard"), 45)
         B.Inserir(cp)
         Assert.Equal("4778V7", cp.ContaTerceiros)
+        ' Eurosaver over 5 kg on days 1-8 and 17-24 keeps the client's account; euroexpress under 35 kg stays on 1A559W.
+        For Each caso In {("eurosaver", 7D, "U1"), ("euroexpress", 10D, "1A559W")}
+            cp = CartaUPS(c, NovoServico("UPS", caso.Item1), caso.Item2)
+            cp.PaisDestinatario = "ES" : cp.CodigoPostalDestinatario = "28001" : cp.CidadeDestinatario = "Madrid" : cp.Data = New Date(2026, 12, 5)
+            B.Inserir(cp)
+            Assert.Equal(caso.Item3, cp.ContaTerceiros)
+        Next
         cp = CartaUPS(c, NovoServico("UPS")) : cp.ContaTerceirosCodigoPostal = Nothing
         Assert.Contains("código postal da conta de faturação", Erro(Sub() B.Inserir(cp)))
         Assert.Equal("U1", cp.ContaTerceiros) : Assert.Equal(0, cp.Carta_Porte)
