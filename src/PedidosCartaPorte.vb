@@ -29,13 +29,15 @@ Public Class PedidosCartaPorte
     End Function
 
     ''' <summary>
-    ''' Each request is validated on its own and a failure is shown in a message box. The whole list
-    ''' is then passed to the data layer regardless.
+    ''' Each request is validated on its own and a failure is shown in a message box. Only the
+    ''' requests that pass are then passed to the data layer.
     ''' </summary>
     Shared Sub Inserir(ByVal Lista As List(Of PedidoCartaPorte))
+        Dim Validos As New List(Of PedidoCartaPorte)
         Lista.ForEach(Sub(Pedido As PedidoCartaPorte)
                           Try
                               Valida(Pedido)
+                              Validos.Add(Pedido)
                           Catch ex As Exception
                               ' IndexOf gives the zero-based index of the first equal element, so
                               ' a duplicated request reports the position of its first occurrence.
@@ -43,7 +45,7 @@ Public Class PedidosCartaPorte
                           End Try
                       End Sub)
 
-        DAL.PedidosCartaPorte.GetInstance.Inserir(Lista)
+        DAL.PedidosCartaPorte.GetInstance.Inserir(Validos)
     End Sub
 
     Shared Sub Inserir(ByVal Pedido As PedidoCartaPorte)

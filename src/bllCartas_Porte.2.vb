@@ -228,6 +228,9 @@ Partial Public Class bllCartas_Porte
         End If
 
         Dim umUtilizador As clsUtilizadores = bllUtilizadores.FichaCompleta(umaCarta_Porte.Cliente)
+        If umUtilizador Is Nothing Then
+            Throw New Exception("O cliente da carta de porte não foi encontrado!")
+        End If
         If Not forcarServico AndAlso umUtilizador.ConverterInterno Then
             ConverterServico(umaCarta_Porte)
         End If

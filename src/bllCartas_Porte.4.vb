@@ -75,12 +75,11 @@ Partial Public Class bllCartas_Porte
     ''' returned, so pass a copy if the source must stay intact.
     ''' </summary>
     Public Shared Function Duplicar(ByVal umaCartaPorte As Classes.clsCartas_Porte) As Classes.clsCartas_Porte
-        ' The customer's record is read before the null check, because the else branch below needs
-        ' its payment defaults.
-        Dim UserInc = bllUtilizadores.FichaCompleta(umaCartaPorte.Cliente)
         If umaCartaPorte Is Nothing Then
             umaCartaPorte = New Classes.clsCartas_Porte
         End If
+        ' The customer's record is read because the else branch below needs its payment defaults.
+        Dim UserInc = bllUtilizadores.FichaCompleta(umaCartaPorte.Cliente)
         ' The state, number, series, partner-carrier fields, pickup number and user are all
         ' cleared, so the copy carries nothing that ties it to the source shipment or its partner
         ' booking.
@@ -458,11 +457,9 @@ Partial Public Class bllCartas_Porte
                                        End Sub)
             ' The state comparison is case-insensitive, so "Anulada" and "ANULADA" both count.
             If CartaPorte.Estado.ToLower = "anulada" Then ListaErros.Add(String.Format("Estado inválido: {0}", CartaPorte.Estado))
-            ' The dates are compared as full Date values, while the messages show only dd-MM-yyyy.
-            ' For example, 05-03-2024 10:00 against 05-03-2024 00:00 reports an error with the
-            ' same day printed twice.
-            If CartaPorte.DataInicial <> CartaPorte.Data Then ListaErros.Add(String.Format("Dia da Carta de Porte {0} diferente da Picagem {1}", CartaPorte.Data.ToString("dd-MM-yyyy"), CartaPorte.DataInicial.ToString("dd-MM-yyyy")))
-            If CartaPorte.DataInicial <> CartaPorte.DataFinal Then ListaErros.Add(String.Format("Dia do inicio da picagem {0} diferente do dia de fim {1}", CartaPorte.DataInicial.ToString("dd-MM-yyyy"), CartaPorte.DataFinal.ToString("dd-MM-yyyy")))
+            ' The dates are compared by day, as the messages show them (dd-MM-yyyy).
+            If CartaPorte.DataInicial.Date <> CartaPorte.Data.Date Then ListaErros.Add(String.Format("Dia da Carta de Porte {0} diferente da Picagem {1}", CartaPorte.Data.ToString("dd-MM-yyyy"), CartaPorte.DataInicial.ToString("dd-MM-yyyy")))
+            If CartaPorte.DataInicial.Date <> CartaPorte.DataFinal.Date Then ListaErros.Add(String.Format("Dia do inicio da picagem {0} diferente do dia de fim {1}", CartaPorte.DataInicial.ToString("dd-MM-yyyy"), CartaPorte.DataFinal.ToString("dd-MM-yyyy")))
         Else
             ListaErros.Add("A carta de porte não tem pacotes")
         End If

@@ -49,7 +49,7 @@ Partial Public Class bllCartas_Porte
         umaCarta_Porte.Total_Pacotes = If(umaCarta_Porte.Pacotes Is Nothing, 0, umaCarta_Porte.Pacotes.Count)
 
         'Validar remetente e destinatário - Paises
-        If (umaCarta_Porte.PaisRemetente.ToUpper = "PT") AndAlso umaCarta_Porte.PaisDestinatario = "PT" Then
+        If (umaCarta_Porte.PaisRemetente.ToUpper = "PT") AndAlso umaCarta_Porte.PaisDestinatario.ToUpper = "PT" Then
             umaCarta_Porte.Tipo = "N"c
         ElseIf umaCarta_Porte.PaisRemetente.ToUpper = "PT" OrElse
             umaCarta_Porte.PaisRemetente.ToUpper = umaCarta_Porte.PaisDestinatario.ToUpper Then
@@ -452,7 +452,7 @@ Partial Public Class bllCartas_Porte
             If cp IsNot Nothing Then
                 Dim numCP As Integer = lista.Where(Function(c) c.CodigoPostal = umaCarta_Porte.CodigoPostalDestinatario).Count
 
-                If numCP > 0 Then Return
+                If numCP > 1 Then Return
 
                 Dim ServicoFichaCP As clsServicos = bllServicos.Ficha(umaCarta_Porte.Servico)
                 If ServicoFichaCP Is Nothing Then
@@ -479,7 +479,7 @@ Partial Public Class bllCartas_Porte
         Dim cp = lista.Where(Function(c) c.CodigoPostal = umaCarta_Porte.CodigoPostalRemetente AndAlso c.Localidade.ToUpper = umaCarta_Porte.CidadeRemetente.ToUpper).FirstOrDefault()
         If (cp Is Nothing) Then Return
         Dim numCP = lista.Where(Function(c) c.CodigoPostal = umaCarta_Porte.CodigoPostalRemetente).Count()
-        If (numCP > 0) Then Return
+        If (numCP > 1) Then Return
         Dim servicoFicha = bllServicos.Ficha(umaCarta_Porte.Servico)
         If (servicoFicha Is Nothing) Then Throw New Exception("O serviço selecionado é inválido: " & umaCarta_Porte.Servico)
 

@@ -7,12 +7,13 @@ Imports Classes
 Public Class bllCodigos_Postais : Inherits bllBase
     Private Shared CodigosPostaisInternos As List(Of CodigoPostalInterno) = Nothing
     ''' <summary>
-    ''' One timestamp serves all three cached readers, so refreshing any of them restarts the hour
+    ''' One timestamp serves all four cached readers, so refreshing any of them restarts the hour
     ''' for the others. For example, a main list loaded at 9:30 and a route list refreshed at 10:00
     ''' are both next reloaded after 11:00.
     ''' </summary>
     Private Shared CodigosPostaisInternosUltimaAtualizacao As Date
     Private Shared CodigosPostaisInternosRotaES As List(Of CodigoPostalInterno) = Nothing
+    Private Shared CodigosPostaisInternosSemRotaES As List(Of CodigoPostalInterno) = Nothing
     Private Shared CodigosPostaisInternosGeralSede As List(Of CodigoPostalInterno) = Nothing
 
     Private Shared CodigosPostaisInternosTodos As List(Of CodigoPostalInterno) = Nothing
@@ -49,12 +50,13 @@ Public Class bllCodigos_Postais : Inherits bllBase
         Return adp_aux.Ficha(Pais, Codigo_Postal, Localidade)
     End Function
     ''' <summary>
-    ''' Clearing the main cache makes the next ListaInternosCach reload. The route and head-office
-    ''' caches stay as they are until their hour expires.
+    ''' Clearing the main and without-route caches makes their next cached reads reload. The route
+    ''' and head-office caches stay as they are until their hour expires.
     ''' </summary>
     Shared Sub GravarInternos(ByVal CodigosPostais As List(Of CodigoPostalInterno))
         DAL.dalCodigos_Postais.GetInstance().GravarInternos(CodigosPostais)
         CodigosPostaisInternos = Nothing
+        CodigosPostaisInternosSemRotaES = Nothing
     End Sub
     ''' <summary>
     ''' Always reads from the data layer and stores the result in the main cache field without
@@ -81,20 +83,19 @@ Public Class bllCodigos_Postais : Inherits bllBase
     End Function
 
     ''' <summary>
-    ''' Fills the same field as ListaInternosCach, so within the hour either method returns
-    ''' whichever list was stored last.
+    ''' Fills its own field, so ListaInternosCach keeps returning the full list.
     ''' </summary>
     Shared Function ListaInternosSemRotaESCach() As List(Of CodigoPostalInterno)
-        If CodigosPostaisInternos Is Nothing OrElse DateTime.Compare(Now, CodigosPostaisInternosUltimaAtualizacao.AddHours(1)) > 0 Then
-            CodigosPostaisInternos = DAL.dalCodigos_Postais.GetInstance().ListaInternosSemRotaES()
+        If CodigosPostaisInternosSemRotaES Is Nothing OrElse DateTime.Compare(Now, CodigosPostaisInternosUltimaAtualizacao.AddHours(1)) > 0 Then
+            CodigosPostaisInternosSemRotaES = DAL.dalCodigos_Postais.GetInstance().ListaInternosSemRotaES()
             CodigosPostaisInternosUltimaAtualizacao = Now
         End If
-        Return CodigosPostaisInternos
+        Return CodigosPostaisInternosSemRotaES
     End Function
 
     Shared Function ListaInternosSemRotaES() As List(Of CodigoPostalInterno)
-        CodigosPostaisInternos = DAL.dalCodigos_Postais.GetInstance().ListaInternosSemRotaES()
-        Return CodigosPostaisInternos
+        CodigosPostaisInternosSemRotaES = DAL.dalCodigos_Postais.GetInstance().ListaInternosSemRotaES()
+        Return CodigosPostaisInternosSemRotaES
     End Function
 
     Shared Function ListaInternosCachRotaES() As List(Of CodigoPostalInterno)

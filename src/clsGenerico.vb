@@ -46,11 +46,11 @@ Public Class Entidades
 
                 ' An Enviália service needs both the agency and the client code before the record
                 ' can be saved.
-                If Not String.IsNullOrEmpty(servico.Empresa) AndAlso servico.Empresa.ToUpper = "ENVIA" AndAlso String.IsNullOrEmpty(registo.ContasExternas.EnvialiaAgencia) Then
+                If Not String.IsNullOrEmpty(servico.Empresa) AndAlso servico.Empresa.ToUpper = "ENVIA" AndAlso (registo.ContasExternas Is Nothing OrElse String.IsNullOrEmpty(registo.ContasExternas.EnvialiaAgencia)) Then
                     Throw New Exception("Falta configurar a agência Enviália.")
                 End If
 
-                If Not String.IsNullOrEmpty(servico.Empresa) AndAlso servico.Empresa.ToUpper = "ENVIA" AndAlso String.IsNullOrEmpty(registo.ContasExternas.EnvialiaCodigoCliente) Then
+                If Not String.IsNullOrEmpty(servico.Empresa) AndAlso servico.Empresa.ToUpper = "ENVIA" AndAlso (registo.ContasExternas Is Nothing OrElse String.IsNullOrEmpty(registo.ContasExternas.EnvialiaCodigoCliente)) Then
                     Throw New Exception("Falta configurar a conta Enviália.")
                 End If
             Next
@@ -58,7 +58,7 @@ Public Class Entidades
 
         ' A UPS service needs account, freight account, user and password all filled in.
         If hasUPS Then
-            If String.IsNullOrEmpty(registo.ContasExternas.UPSConta) OrElse String.IsNullOrEmpty(registo.ContasExternas.UPSPagamentoPortesConta) OrElse String.IsNullOrEmpty(registo.ContasExternas.UPSUser) OrElse String.IsNullOrEmpty(registo.ContasExternas.UPSPass) Then
+            If registo.ContasExternas Is Nothing OrElse String.IsNullOrEmpty(registo.ContasExternas.UPSConta) OrElse String.IsNullOrEmpty(registo.ContasExternas.UPSPagamentoPortesConta) OrElse String.IsNullOrEmpty(registo.ContasExternas.UPSUser) OrElse String.IsNullOrEmpty(registo.ContasExternas.UPSPass) Then
                 Throw New Exception("Falta configurar a conta UPS.")
             Else
                 ' When customs charges are collected at the destination, no paying account is

@@ -40,19 +40,32 @@ Public Class CartasPorteTests
     End Sub
 
     <Fact>
-    Sub ConverterServico_CodigoPostalInternoMantemServico()
+    Sub ConverterServico_CodigoPostalInternoPassaAoServicoInterno()
         Dim e As New Entidade With {.Codigo = Chave("E"), .Nome = "E", .Particular = False, .Tipo = TiposEntidade.Potencial, .ContasExternas = New clsCliente, .Servicos = New List(Of clsClienteServico)}
         Entidades.Gravar(e)
+        Dim k = Chave("1")
         Dim c = NovoCliente(Sub(u)
                                 u.ConverterInterno = True : u.Entidade = e.ID
                             End Sub)
-        Dim cp = NovaCarta(c, NovoServico())
-        cp.NomeRemetente = c.Nome : cp.CodigoPostalDestinatario = Chave("4")
-        bllCodigos_Postais.GravarInternos({New CodigoPostalInterno With {.CodigoPostal = cp.CodigoPostalDestinatario, .Localidade = "PORTO", .Filial = "PRT"}}.ToList())
-        Dim servico = cp.Servico
-        B.Inserir(cp)
-        Dim lida = B.Ficha(cp.ID)
-        Assert.Equal({servico, "sede"}, {lida.Servico, lida.FilialDestino})
+        Dim cES = NovoCliente(Sub(u)
+                                  u.ConverterInterno = True : u.Entidade = e.ID : u.Codigo_Postal = k
+                              End Sub)
+        Dim s = NovoServico(), interno = NovoServico().Servico
+        s.ServicoInterno = interno : bllServicos.Alterar(s)
+        ' One entry for the recipient's code, two for an ambiguous code, and the sender's code on route ES.
+        Dim cps = {NovaCarta(c, s), NovaCarta(c, s), NovaCarta(cES, s)}
+        cps(0).CodigoPostalDestinatario = Chave("4") : cps(1).CodigoPostalDestinatario = Chave("4") : cps(2).CodigoPostalRemetente = k
+        Dim i = Function(cod As String, loc As String, rota As String) New CodigoPostalInterno With {.CodigoPostal = cod, .Localidade = loc, .Filial = "PRT", .Rota = rota}
+        bllCodigos_Postais.GravarInternos({i(cps(0).CodigoPostalDestinatario, "PORTO", Nothing), i(cps(1).CodigoPostalDestinatario, "PORTO", Nothing),
+            i(cps(1).CodigoPostalDestinatario, "GAIA", Nothing), i(k, "LISBOA", "ES")}.ToList())
+        GetType(bllCodigos_Postais).GetField("CodigosPostaisInternosRotaES", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
+        Dim lidas = cps.Select(Function(cp)
+                                   cp.NomeRemetente = c.Nome
+                                   B.Inserir(cp)
+                                   Dim lida = B.Ficha(cp.ID)
+                                   Return lida.Servico & "/" & lida.FilialDestino & "/" & lida.ServicoFaturacao
+                               End Function)
+        Assert.Equal({interno & "/PRT/" & s.Servico, s.Servico & "/sede/", interno & "/PRT/" & s.Servico}, lidas)
     End Sub
 
     <Fact>
@@ -103,6 +116,7 @@ Public Class CartasPorteTests
         Assert.Equal("T9", B.Duplicar(cp).ContaTerceiros)
         cp.ContaTerceiros = "Y6W565"
         Assert.Equal("DEF", B.Duplicar(cp).ContaTerceiros) : Assert.Equal(PagamentoPortesTipo.Cliente, cp.PagamentoPortes)
+        Assert.Equal("Aberta", B.Duplicar(Nothing).Estado)
     End Sub
 
     <Fact>

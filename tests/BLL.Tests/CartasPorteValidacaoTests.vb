@@ -24,6 +24,7 @@ Public Class CartasPorteValidacaoTests
         cp.Pacotes(0).Peso = 1.234D : cp.Pacotes(1).Peso = 0.125D
         Assert.True(B.Validar_Carta_Porte(cp))
         Assert.Equal("N"c, cp.Tipo) : Assert.Equal("E"c, cp.Tipo_Destinatario) : Assert.Equal(1.35D, cp.Total_Kgs) : Assert.Equal(2S, cp.Pacotes(1).Id_Pacote)
+        cp = C() : cp.PaisDestinatario = "pt" : B.Validar_Carta_Porte(cp) : Assert.Equal("N"c, cp.Tipo)
         cp = C() : cp.PaisDestinatario = "ES" : B.Validar_Carta_Porte(cp) : Assert.Equal("E"c, cp.Tipo)
         cp = C() : cp.PaisRemetente = "ES" : B.Validar_Carta_Porte(cp) : Assert.Equal("I"c, cp.Tipo)
         cp = C() : cp.PaisRemetente = "ES" : cp.PaisDestinatario = "FR" : cp.Pacotes(0).Descricao = Nothing : cp.Pacotes(0).Peso = 0

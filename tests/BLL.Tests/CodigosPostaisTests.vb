@@ -29,13 +29,15 @@ Public Class CodigosPostaisTests
         Assert.Same(rotaES, CP.ListaInternosCachRotaES())
         Assert.Empty(locais(rotaES))
         Assert.Equal({"Porto"}, locais(CP.ListaInternosSemRotaES()))
+        Assert.Equal({"Porto", "Vigo"}, locais(CP.ListaInternosCach()))
         Assert.Equal({"Vigo"}, locais(CP.ListaInternosGeralSede()))
         Assert.Equal({"Faro", "Porto", "Vigo"}, locais(CP.ListaInternosTodos()))
         CP.GravarInternos({novo("Porto", "PRT", Nothing, False)}.ToList())
+        Assert.Empty(locais(CP.ListaInternosSemRotaESCach()))
         Assert.Equal({"Vigo"}, locais(CP.ListaInternosCach()))
         Dim ativos = CP.ListaInternos()
         Assert.Equal({"Vigo"}, locais(ativos))
-        Assert.Same(ativos, CP.ListaInternosSemRotaESCach())
+        Assert.Same(ativos, CP.ListaInternosCach())
         Assert.Same(CP.ListaInternosGeralSede(), CP.ListaInternosCachGeralSede())
     End Sub
 

@@ -26,9 +26,13 @@ Public Class CotacoesTests
         Dim pais = Chave("P"), s = ServicosTests.ComPrecos(pais), para = Chave("c").ToLower() & "@exemplo.pt"
         bllUtilizadores.UtilizadorAtual = New clsUtilizadores With {.Username = "op", .Email = "op@exemplo.pt"}
         Dim p = Pedido("", pais)
+        p.Volumes = 3 : p.Comprimento = 40 : p.Largura = 25 : p.Altura = 15
         bllUtilizadores.EnviarPedirCotacao(p, bllUtilizadores.PedirCotacao(p), para)
         Dim eml = Mails(para).Single().Replace(vbCr, "")
-        Assert.Contains(s, Text.Encoding.UTF8.GetString(Convert.FromBase64String(eml.Substring(eml.IndexOf(vbLf & vbLf)))))
+        Dim texto = Text.Encoding.UTF8.GetString(Convert.FromBase64String(eml.Substring(eml.IndexOf(vbLf & vbLf))))
+        Assert.Contains(s, texto)
+        Assert.Contains(String.Join("", {"3", 7D.ToString("0.00"), 21D.ToString("0.00"), "40", "25", "15"}.Select(Function(v) "<td>" & v & "</td>")),
+                        texto.Replace(vbLf, "").Replace(" ", ""))
     End Sub
 
 End Class
