@@ -64,7 +64,7 @@ Public Class CartasPorteTests
                                    B.Inserir(cp)
                                    Dim lida = B.Ficha(cp.ID)
                                    Return lida.Servico & "/" & lida.FilialDestino & "/" & lida.ServicoFaturacao
-                               End Function)
+                               End Function).ToList()
         Assert.Equal({interno & "/PRT/" & s.Servico, s.Servico & "/sede/", interno & "/PRT/" & s.Servico}, lidas)
     End Sub
 
