@@ -49,6 +49,11 @@ Public Class CartasPorteTransportadorasTests
             B.Inserir(cp)
             Assert.Equal(caso.Item3, cp.ContaTerceiros)
         Next
+        ' Euroexpress on 1A559W to GB moves to 4778V7 at any weight.
+        cp = CartaUPS(Ups("1A559W"), NovoServico("UPS", "euroexpress"), 10)
+        cp.PaisDestinatario = "GB" : cp.CodigoPostalDestinatario = "SW1A 1AA" : cp.CidadeDestinatario = "London"
+        B.Inserir(cp)
+        Assert.Equal("4778V7", cp.ContaTerceiros)
         cp = CartaUPS(c, NovoServico("UPS")) : cp.ContaTerceirosCodigoPostal = Nothing
         Assert.Contains("código postal da conta de faturação", Erro(Sub() B.Inserir(cp)))
         Assert.Equal("U1", cp.ContaTerceiros) : Assert.Equal(0, cp.Carta_Porte)
