@@ -71,13 +71,13 @@ Partial Public Class bllCartas_Porte
         If Not String.IsNullOrEmpty(umaCarta_Porte.Empresa_Externa) Then
             Select Case umaCarta_Porte.Empresa_Externa.ToUpper
                 Case "UPS"
-                    InserirUPS(umaCarta_Porte, Sub() Inserir_CP_ordemacoes(umaCarta_Porte), userCliente, Etiqueta)
+                    InserirUPS(umaCarta_Porte, Sub() Inserir_CP_Operacao(umaCarta_Porte), userCliente, Etiqueta)
                 Case "ENVIA"
-                    InserirEnvialia(umaCarta_Porte, Sub() Inserir_CP_ordemacoes(umaCarta_Porte), userCliente)
+                    InserirEnvialia(umaCarta_Porte, Sub() Inserir_CP_Operacao(umaCarta_Porte), userCliente)
                 Case "CTTEX"
-                    InserirCTTExpresso(umaCarta_Porte, Sub() Inserir_CP_ordemacoes(umaCarta_Porte))
+                    InserirCTTExpresso(umaCarta_Porte, Sub() Inserir_CP_Operacao(umaCarta_Porte))
                 Case "CORRE"
-                    InserirCorreos(umaCarta_Porte, Sub() Inserir_CP_ordemacoes(umaCarta_Porte))
+                    InserirCorreos(umaCarta_Porte, Sub() Inserir_CP_Operacao(umaCarta_Porte))
                 Case Else
                     InserirCP(umaCarta_Porte)
             End Select
@@ -258,11 +258,11 @@ Partial Public Class bllCartas_Porte
         If Not String.IsNullOrEmpty(umaCarta_Porte.Empresa_Externa) Then
             Select Case umaCarta_Porte.Empresa_Externa.ToUpper
                 Case "UPS"
-                    InserirUPS(umaCarta_Porte, Sub() Alterar_CP_ordemacoes(umaCarta_Porte, Operador), umUtilizador, Etiqueta)
+                    InserirUPS(umaCarta_Porte, Sub() Alterar_CP_Operacao(umaCarta_Porte, Operador), umUtilizador, Etiqueta)
                 Case "ENVIA"
-                    InserirEnvialia(umaCarta_Porte, Sub() Alterar_CP_ordemacoes(umaCarta_Porte, Operador), umUtilizador)
+                    InserirEnvialia(umaCarta_Porte, Sub() Alterar_CP_Operacao(umaCarta_Porte, Operador), umUtilizador)
                 Case "CTTEX"
-                    InserirCTTExpresso(umaCarta_Porte, Sub() Alterar_CP_ordemacoes(umaCarta_Porte, Operador))
+                    InserirCTTExpresso(umaCarta_Porte, Sub() Alterar_CP_Operacao(umaCarta_Porte, Operador))
                 Case Else
                     AlterarCP(umaCarta_Porte, Operador)
             End Select

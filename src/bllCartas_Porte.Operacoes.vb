@@ -12,11 +12,11 @@ Imports Integration.Fornecedores.UPS.UPSProvider.ModeloDados.Request.UploadFile
 Partial Public Class bllCartas_Porte
     Inherits bllBase
 
-    Private Shared Sub Inserir_CP_ordemacoes(ByVal umaCarta_Porte As Classes.clsCartas_Porte)
+    Private Shared Sub Inserir_CP_Operacao(ByVal umaCarta_Porte As Classes.clsCartas_Porte)
         InserirCP(umaCarta_Porte)
     End Sub
 
-    Private Shared Sub Alterar_CP_ordemacoes(ByVal umaCarta_Porte As Classes.clsCartas_Porte, ByVal Operador As String)
+    Private Shared Sub Alterar_CP_Operacao(ByVal umaCarta_Porte As Classes.clsCartas_Porte, ByVal Operador As String)
         AlterarCP(umaCarta_Porte, Operador)
     End Sub
 
