@@ -453,8 +453,6 @@ Partial Public Class bllCartas_Porte
         Dim ListaErros As New List(Of String)
 
         If CartaPorte.Volumes IsNot Nothing Then
-            CartaPorte.Volumes.ForEach(Sub(x)
-                                       End Sub)
             ' The state comparison is case-insensitive, so "Anulada" and "ANULADA" both count.
             If CartaPorte.Estado.ToLower = "anulada" Then ListaErros.Add(String.Format("Estado inválido: {0}", CartaPorte.Estado))
             ' The dates are compared by day, as the messages show them (dd-MM-yyyy).

@@ -126,25 +126,20 @@ Partial Public Class bllCartas_Porte
     End Sub
     Private Shared Sub InserirCTTExpresso(umaCarta_Porte As clsCartas_Porte, Operacao As Action)
 
-        Dim pesoTotal As Decimal = umaCarta_Porte.Pacotes.Select(Function(x) CDec(Convert.ToSingle(x.PesoV))).Sum
-        Dim comprimentoTotal As Decimal = umaCarta_Porte.Pacotes.Select(Function(x) CDec(Convert.ToSingle(x.Comprimento))).Sum
-        Dim larguraTotal As Decimal = umaCarta_Porte.Pacotes.Select(Function(x) CDec(Convert.ToSingle(x.Largura))).Sum
-        Dim alturaTotal As Decimal = umaCarta_Porte.Pacotes.Select(Function(x) CDec(Convert.ToSingle(x.Altura))).Sum
-
         If Not umaCarta_Porte.CTTExpressoAuthenticationID.HasValue Then
-            Throw New [Exception]("Código de autenticação não definido!")
+            Throw New Exception("Código de autenticação não definido!")
         End If
 
         If String.IsNullOrEmpty(umaCarta_Porte.CTTExpressoClientId) Then
-            Throw New [Exception]("Código de cliente não definido!")
+            Throw New Exception("Código de cliente não definido!")
         End If
 
         If String.IsNullOrEmpty(umaCarta_Porte.CTTExpressoContractId) Then
-            Throw New [Exception]("Código do contrato não definido!")
+            Throw New Exception("Código do contrato não definido!")
         End If
 
         If Not umaCarta_Porte.CTTExpressoUserId.HasValue Then
-            Throw New [Exception]("Código do utilizador não definido!")
+            Throw New Exception("Código do utilizador não definido!")
         End If
 
         ' The contract overrides come after the presence checks, so the original IDs must still be
@@ -162,12 +157,12 @@ Partial Public Class bllCartas_Porte
         End If
 
         ' For these two services, cash on delivery always forces cash collection.
-        If umaCarta_Porte.Servico.ToLower() = "femacargavol" AndAlso umaCarta_Porte.Contra_Reembolso = "1" AndAlso umaCarta_Porte.CobrancaDinheiro = "0" Then
-            umaCarta_Porte.CobrancaDinheiro = "1"
+        If umaCarta_Porte.Servico.ToLower() = "femacargavol" AndAlso umaCarta_Porte.Contra_Reembolso AndAlso Not umaCarta_Porte.CobrancaDinheiro Then
+            umaCarta_Porte.CobrancaDinheiro = True
         End If
 
-        If umaCarta_Porte.Servico.ToLower() = "femacargaplt" AndAlso umaCarta_Porte.Contra_Reembolso = "1" AndAlso umaCarta_Porte.CobrancaDinheiro = "0" Then
-            umaCarta_Porte.CobrancaDinheiro = "1"
+        If umaCarta_Porte.Servico.ToLower() = "femacargaplt" AndAlso umaCarta_Porte.Contra_Reembolso AndAlso Not umaCarta_Porte.CobrancaDinheiro Then
+            umaCarta_Porte.CobrancaDinheiro = True
         End If
         ' Numbering comes after every check above, so a rejected note uses no number.
         If String.IsNullOrEmpty(umaCarta_Porte.Serie) Then
@@ -197,7 +192,7 @@ Partial Public Class bllCartas_Porte
             ' returns.
             For Each pacote In umaCarta_Porte.Pacotes
                 Dim adp As dalCartas_Porte = dalCartas_Porte.GetInstance()
-                adp.Alterar_Correos(umaCarta_Porte.Serie, CStr(umaCarta_Porte.Carta_Porte), pacote.BarCode, CInt(pacote.Id_Pacote))
+                adp.Alterar_Correos(umaCarta_Porte.Serie, CStr(umaCarta_Porte.Carta_Porte), pacote.BarCode, pacote.Id_Pacote)
             Next
 
         End Using
@@ -213,7 +208,7 @@ Partial Public Class bllCartas_Porte
     ''' </summary>
     Public Shared Sub Alterar(umaCarta_Porte As clsCartas_Porte, Operador As String, Optional Etiqueta As TipoEtiqueta = TipoEtiqueta.PDF, Optional forcarServico As Boolean = False)
         If Not String.IsNullOrEmpty(umaCarta_Porte.Num_Carta_Porte_Ext) Then
-            Throw New [Exception]("A carta de porte não pode ser alterada porque já foi exportada para o operador!")
+            Throw New Exception("A carta de porte não pode ser alterada porque já foi exportada para o operador!")
         End If
 
         If Validar_Carta_Porte(umaCarta_Porte) = False Then

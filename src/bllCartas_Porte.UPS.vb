@@ -31,7 +31,6 @@ Partial Public Class bllCartas_Porte
             ' Package totals sum every package in the carta. With no packages each sum is 0 and
             ' all size limits pass. Values are summed as Single before conversion to Decimal, so
             ' limits are compared after Single rounding.
-            Dim umTotalPesoVolumétrico As Decimal = CType(umaCarta_Porte.Pacotes.Sum(Function(x) Convert.ToSingle(x.PesoV)), Decimal)
             ' Each package adds twice its height plus twice its width. Adding the total length
             ' gives the size measure tested against 3. For one package 0.3 high, 0.2 wide and 0.5
             ' long: 0.6 + 0.4 = 1.0, plus 0.5 = 1.5, which is under 3.
@@ -82,7 +81,7 @@ Partial Public Class bllCartas_Porte
                 If umaCarta_Porte.Servico.ToLower = "eurosaver" AndAlso umUtilizador.UPS_Conta <> "Y5523Y" AndAlso
                     umUtilizador.UPS_Conta <> "Y6W565" AndAlso
                     umaCarta_Porte.Tipo_Pacote.ToUpper = "LTR" AndAlso
-                    Not existeZonasExtendidas AndAlso Convert.ToDouble(umaCarta_Porte.Total_Kgs) <= 0.5 AndAlso
+                    Not existeZonasExtendidas AndAlso umaCarta_Porte.Total_Kgs <= 0.5 AndAlso
                    {"ES", "AT", "BE", "DE", "FR", "GB", "IT", "LU", "MC", "NL", "SF", "CZ", "HR", "HU", "PL", "SI", "BG", "CY", "EE", "LT", "LV", "MT", "RO", "AL", "BA",
                     "BR", "BY", "KG", "KZ", "LY", "MA", "MD", "ME", "MK", "MZ", "RS", "RU", "TJ", "TM", "TR", "UA", "UZ", "AE", "AR", "AU", "BH", "CL", "CM", "CN", "CV",
                     "EG", "GA", "HK", "HT", "ID", "IL", "IN", "IQ", "JO", "JP", "KR", "KW", "LB", "MR", "MX", "MY", "NG", "NZ", "PE", "PH", "PS", "SA", "SG", "SK", "SN",
@@ -113,7 +112,7 @@ Partial Public Class bllCartas_Porte
                                     umaCarta_Porte.Total_Kgs <= 5 AndAlso
                                     Math.Max(umaCarta_Porte.Total_Kgs, umTotalPesoVolumétrico) <= 5 AndAlso
                                     {"CH"}.Contains(umaCarta_Porte.PaisDestinatario.ToUpper) AndAlso
-                                    umaCarta_Porte.Total_Pacotes = "1" AndAlso
+                                    umaCarta_Porte.Total_Pacotes = 1 AndAlso
                                     (umTotalAlturaMaisLarguraMaisComprimento + umTotalComprimento < 3 AndAlso umTotalComprimento <= 1 AndAlso umTotalLargura <= 1 AndAlso umTotalAltura <= 1) Then
                     umUtilizador.UPS_Conta = "1A559W"
                     umaCarta_Porte.ContaTerceiros = "1A559W"
@@ -130,7 +129,7 @@ Partial Public Class bllCartas_Porte
                 If umaCarta_Porte.Servico.ToLower = "eurosaver" AndAlso umUtilizador.UPS_Conta <> "Y5523Y" AndAlso
                         umUtilizador.UPS_Conta <> "Y6W565" AndAlso
                         umaCarta_Porte.Tipo_Pacote.ToUpper = "LTR" AndAlso
-                        Not existeZonasExtendidas AndAlso Convert.ToDouble(umaCarta_Porte.Total_Kgs) <= 0.5 AndAlso
+                        Not existeZonasExtendidas AndAlso umaCarta_Porte.Total_Kgs <= 0.5 AndAlso
                        {"ES", "AT", "BE", "DE", "FR", "GB", "IT", "LU", "MC", "NL", "SF", "CZ", "HR", "HU", "PL", "SI", "BG", "CY", "EE", "LT", "LV", "MT", "RO", "AL", "BA",
                         "BR", "BY", "KG", "KZ", "LY", "MA", "MD", "ME", "MK", "MZ", "RS", "RU", "TJ", "TM", "TR", "UA", "UZ", "AE", "AR", "AU", "BH", "CL", "CM", "CN", "CV",
                         "EG", "GA", "HK", "HT", "ID", "IL", "IN", "IQ", "JO", "JP", "KR", "KW", "LB", "MR", "MX", "MY", "NG", "NZ", "PE", "PH", "PS", "SA", "SG", "SK", "SN",
@@ -168,7 +167,7 @@ Partial Public Class bllCartas_Porte
                                     umaCarta_Porte.Total_Kgs <= 10 AndAlso
                                     Math.Max(umaCarta_Porte.Total_Kgs, umTotalPesoVolumétrico) <= 10 AndAlso
                                     {"CH"}.Contains(umaCarta_Porte.PaisDestinatario.ToUpper) AndAlso
-                                    umaCarta_Porte.Total_Pacotes = "1" AndAlso
+                                    umaCarta_Porte.Total_Pacotes = 1 AndAlso
                                     umTotalAlturaMaisLarguraMaisComprimento + umTotalComprimento < 3 AndAlso (umTotalComprimento <= 1) AndAlso umTotalLargura <= 1 AndAlso umTotalAltura <= 1 Then
                     ' CH gets the same limits only for a single package.
                     umUtilizador.UPS_Conta = "1A559W"
@@ -253,8 +252,6 @@ Partial Public Class bllCartas_Porte
             existeZonasExtendidas = DAL.dalCartas_Porte.GetInstance.getSeZonaExtentidaUPS(umaCarta_Porte.CodigoPostalDestinatario, umaCarta_Porte.CidadeDestinatario, umaCarta_Porte.PaisDestinatario)
             Dim umTotalAlturaMaisLarguraMaisComprimento As Decimal = CType(umaCarta_Porte.Pacotes.Sum(Function(x) Convert.ToSingle((x.Altura * 2) + (x.Largura * 2))), Decimal)
             Dim umTotalComprimento As Decimal = CType(umaCarta_Porte.Pacotes.Sum(Function(x) Convert.ToSingle(x.Comprimento)), Decimal)
-            Dim umTotalLargura As Decimal = CType(umaCarta_Porte.Pacotes.Sum(Function(x) Convert.ToSingle(x.Largura)), Decimal)
-            Dim umTotalAltura As Decimal = CType(umaCarta_Porte.Pacotes.Sum(Function(x) Convert.ToSingle(x.Altura)), Decimal)
 
             ' This block runs after the earlier ones, so it also sees 1A559W set by them.
             ' Femastandard on 1A559W moves to 4778V7 when it is over 40 kg actual or chargeable,
@@ -282,8 +279,6 @@ Partial Public Class bllCartas_Porte
             existeZonasExtendidas = DAL.dalCartas_Porte.GetInstance.getSeZonaExtentidaUPS(umaCarta_Porte.CodigoPostalDestinatario, umaCarta_Porte.CidadeDestinatario, umaCarta_Porte.PaisDestinatario)
             Dim umTotalAlturaMaisLarguraMaisComprimento As Decimal = CType(umaCarta_Porte.Pacotes.Sum(Function(x) Convert.ToSingle((x.Altura * 2) + (x.Largura * 2))), Decimal)
             Dim umTotalComprimento As Decimal = CType(umaCarta_Porte.Pacotes.Sum(Function(x) Convert.ToSingle(x.Comprimento)), Decimal)
-            Dim umTotalLargura As Decimal = CType(umaCarta_Porte.Pacotes.Sum(Function(x) Convert.ToSingle(x.Largura)), Decimal)
-            Dim umTotalAltura As Decimal = CType(umaCarta_Porte.Pacotes.Sum(Function(x) Convert.ToSingle(x.Altura)), Decimal)
 
             ' Eurosaver on 1A559W moves to 4778V7 for any IC destination, whatever the weight.
             If umaCarta_Porte.Servico.ToLower = "eurosaver" AndAlso umUtilizador.UPS_Conta = "1A559W" AndAlso {"IC"}.Contains(umaCarta_Porte.PaisDestinatario.ToUpper) Then
@@ -332,8 +327,6 @@ Partial Public Class bllCartas_Porte
             existeZonasExtendidas = DAL.dalCartas_Porte.GetInstance.getSeZonaExtentidaUPS(umaCarta_Porte.CodigoPostalDestinatario, umaCarta_Porte.CidadeDestinatario, umaCarta_Porte.PaisDestinatario)
             Dim umTotalAlturaMaisLarguraMaisComprimento As Decimal = CType(umaCarta_Porte.Pacotes.Sum(Function(x) Convert.ToSingle((x.Altura * 2) + (x.Largura * 2))), Decimal)
             Dim umTotalComprimento As Decimal = CType(umaCarta_Porte.Pacotes.Sum(Function(x) Convert.ToSingle(x.Comprimento)), Decimal)
-            Dim umTotalLargura As Decimal = CType(umaCarta_Porte.Pacotes.Sum(Function(x) Convert.ToSingle(x.Largura)), Decimal)
-            Dim umTotalAltura As Decimal = CType(umaCarta_Porte.Pacotes.Sum(Function(x) Convert.ToSingle(x.Altura)), Decimal)
 
             ' Euroexpress on 1A559W moves to 4778V7 for GB, SF, WL and IC, with no weight or size
             ' test.
@@ -374,20 +367,13 @@ Partial Public Class bllCartas_Porte
         If umaCarta_Porte.ContaTerceiros = "Y6W565" AndAlso umaCarta_Porte.Servico.ToLower = "femastdcaixa" Then
 
 
-            Dim umTotalPesoVolumétrico As Decimal = CType(umaCarta_Porte.Pacotes.Sum(Function(x) Convert.ToSingle(x.PesoV)), Decimal)
-            Dim umTotalAlturaMaisLarguraMaisComprimento As Decimal = CType(umaCarta_Porte.Pacotes.Sum(Function(x) Convert.ToSingle((x.Altura * 2) + (x.Largura * 2))), Decimal)
-            Dim umTotalComprimento As Decimal = CType(umaCarta_Porte.Pacotes.Sum(Function(x) Convert.ToSingle(x.Comprimento)), Decimal)
-            Dim umTotalLargura As Decimal = CType(umaCarta_Porte.Pacotes.Sum(Function(x) Convert.ToSingle(x.Largura)), Decimal)
-            Dim umTotalAltura As Decimal = CType(umaCarta_Porte.Pacotes.Sum(Function(x) Convert.ToSingle(x.Altura)), Decimal)
-            Dim existeZonasExtendidas As Boolean
-            existeZonasExtendidas = DAL.dalCartas_Porte.GetInstance.getSeZonaExtentidaUPS(umaCarta_Porte.CodigoPostalDestinatario, umaCarta_Porte.CidadeDestinatario, umaCarta_Porte.PaisDestinatario)
 
 
             ' This branch also requires the user's own ContaTerceiros to be Y6W565. Clearing
             ' ContaTerceiros lets the fallback further down fill it from UPS_Conta.
             If umaCarta_Porte.Servico.ToLower = "femastdcaixa" AndAlso umUtilizador.UPS_Conta = "1A559W" AndAlso umUtilizador.ContaTerceiros = "Y6W565" Then
                 umUtilizador.UPS_Conta = "1A559W"
-                umaCarta_Porte.PagamentoPortes = "1"
+                umaCarta_Porte.PagamentoPortes = Classes.PagamentoPortesTipo.Cliente
                 umaCarta_Porte.ContaTerceiros = ""
 
 
@@ -401,30 +387,23 @@ Partial Public Class bllCartas_Porte
         If umaCarta_Porte.ContaTerceiros = "Y6W565" AndAlso umaCarta_Porte.Servico.ToLower = "eurosaver" Then
 
             Dim umTotalPesoVolumétrico As Decimal = CType(umaCarta_Porte.Pacotes.Sum(Function(x) Convert.ToSingle(x.PesoV)), Decimal)
-            Dim existeZonasExtendidas As Boolean
-            existeZonasExtendidas = DAL.dalCartas_Porte.GetInstance.getSeZonaExtentidaUPS(umaCarta_Porte.CodigoPostalDestinatario, umaCarta_Porte.CidadeDestinatario, umaCarta_Porte.PaisDestinatario)
-            Dim umTotalAlturaMaisLarguraMaisComprimento As Decimal = CType(umaCarta_Porte.Pacotes.Sum(Function(x) Convert.ToSingle((x.Altura * 2) + (x.Largura * 2))), Decimal)
-            Dim umTotalComprimento As Decimal = CType(umaCarta_Porte.Pacotes.Sum(Function(x) Convert.ToSingle(x.Comprimento)), Decimal)
-            Dim umTotalLargura As Decimal = CType(umaCarta_Porte.Pacotes.Sum(Function(x) Convert.ToSingle(x.Largura)), Decimal)
-            Dim umTotalAltura As Decimal = CType(umaCarta_Porte.Pacotes.Sum(Function(x) Convert.ToSingle(x.Altura)), Decimal)
 
 
             ' Eurosaver to US at 1.5 to 18 kg inclusive, for both actual and chargeable weight,
             ' sets payment to "1" and bills UPS_Conta.
             If umUtilizador.UPS_Conta = "1A559W" AndAlso umUtilizador.ContaTerceiros = "Y6W565" AndAlso
-                Convert.ToDouble(umaCarta_Porte.Total_Kgs) >= 1.5 AndAlso
-                Convert.ToDouble(Math.Max(umaCarta_Porte.Total_Kgs, umTotalPesoVolumétrico)) >= 1.5 AndAlso
+                umaCarta_Porte.Total_Kgs >= 1.5 AndAlso
+                Math.Max(umaCarta_Porte.Total_Kgs, umTotalPesoVolumétrico) >= 1.5 AndAlso
                 umaCarta_Porte.Total_Kgs <= 18 AndAlso
                 Math.Max(umaCarta_Porte.Total_Kgs, umTotalPesoVolumétrico) <= 18 AndAlso
                 umaCarta_Porte.PaisDestinatario.ToUpper = "US" Then
                 umUtilizador.UPS_Conta = "1A559W"
-                umaCarta_Porte.PagamentoPortes = "1"
+                umaCarta_Porte.PagamentoPortes = Classes.PagamentoPortesTipo.Cliente
                 umaCarta_Porte.ContaTerceiros = ""
 
             Else
                 ' Any other eurosaver shipment on this account takes the user's default payment
                 ' type and billing account.
-                umUtilizador.UPS_Conta = umUtilizador.UPS_Conta
                 umaCarta_Porte.PagamentoPortes = umUtilizador.PagamentoPortes
                 umaCarta_Porte.ContaTerceiros = umUtilizador.ContaTerceiros
             End If
@@ -433,34 +412,25 @@ Partial Public Class bllCartas_Porte
         If umaCarta_Porte.ContaTerceiros = "Y6W565" AndAlso umaCarta_Porte.Servico.ToLower = "euroexpress" Then
 
             Dim umTotalPesoVolumétrico As Decimal = CType(umaCarta_Porte.Pacotes.Sum(Function(x) Convert.ToSingle(x.PesoV)), Decimal)
-            Dim existeZonasExtendidas As Boolean
-            existeZonasExtendidas = DAL.dalCartas_Porte.GetInstance.getSeZonaExtentidaUPS(umaCarta_Porte.CodigoPostalDestinatario, umaCarta_Porte.CidadeDestinatario, umaCarta_Porte.PaisDestinatario)
-            Dim umTotalAlturaMaisLarguraMaisComprimento As Decimal = CType(umaCarta_Porte.Pacotes.Sum(Function(x) Convert.ToSingle((x.Altura * 2) + (x.Largura * 2))), Decimal)
-            Dim umTotalComprimento As Decimal = CType(umaCarta_Porte.Pacotes.Sum(Function(x) Convert.ToSingle(x.Comprimento)), Decimal)
-            Dim umTotalLargura As Decimal = CType(umaCarta_Porte.Pacotes.Sum(Function(x) Convert.ToSingle(x.Largura)), Decimal)
-            Dim umTotalAltura As Decimal = CType(umaCarta_Porte.Pacotes.Sum(Function(x) Convert.ToSingle(x.Altura)), Decimal)
 
 
             ' Euroexpress to US follows the same pattern with a range of 0.5 to 22 kg.
             If umUtilizador.UPS_Conta = "1A559W" AndAlso umUtilizador.ContaTerceiros = "Y6W565" AndAlso
                {"1A559W", "4778V7", "4792V5", "Y6W565"}.Contains(umaCarta_Porte.ContaTerceiros) AndAlso
-                Convert.ToDouble(umaCarta_Porte.Total_Kgs) >= 0.5 AndAlso
-                Convert.ToDouble(Math.Max(umaCarta_Porte.Total_Kgs, umTotalPesoVolumétrico)) >= 0.5 AndAlso
+                umaCarta_Porte.Total_Kgs >= 0.5 AndAlso
+                Math.Max(umaCarta_Porte.Total_Kgs, umTotalPesoVolumétrico) >= 0.5 AndAlso
                 umaCarta_Porte.Total_Kgs <= 22 AndAlso
                 Math.Max(umaCarta_Porte.Total_Kgs, umTotalPesoVolumétrico) <= 22 AndAlso
                 umaCarta_Porte.PaisDestinatario.ToUpper = "US" Then
                 umUtilizador.UPS_Conta = "1A559W"
-                umaCarta_Porte.PagamentoPortes = "1"
+                umaCarta_Porte.PagamentoPortes = Classes.PagamentoPortesTipo.Cliente
                 umaCarta_Porte.ContaTerceiros = ""
             ElseIf Not {"1A559W", "4778V7", "4792V5", "Y6W565"}.Contains(umaCarta_Porte.ContaTerceiros) AndAlso
-                Convert.ToDouble(umaCarta_Porte.Total_Kgs) >= 0.5 AndAlso
-                Convert.ToDouble(Math.Max(umaCarta_Porte.Total_Kgs, umTotalPesoVolumétrico)) >= 0.5 AndAlso
+                umaCarta_Porte.Total_Kgs >= 0.5 AndAlso
+                Math.Max(umaCarta_Porte.Total_Kgs, umTotalPesoVolumétrico) >= 0.5 AndAlso
                 umaCarta_Porte.Total_Kgs <= 22 AndAlso
                 Math.Max(umaCarta_Porte.Total_Kgs, umTotalPesoVolumétrico) <= 22 Then
-                umaCarta_Porte.PagamentoPortes = "3"
-                umaCarta_Porte.ContaTerceiros = umaCarta_Porte.ContaTerceiros
-                umaCarta_Porte.PagamentoDespesasAlfandegarias = umaCarta_Porte.PagamentoDespesasAlfandegarias
-                umaCarta_Porte.PagamentoDespesasAlfandegariasConta = umaCarta_Porte.PagamentoDespesasAlfandegariasConta
+                umaCarta_Porte.PagamentoPortes = Classes.PagamentoPortesTipo.Transportado
 
             End If
 

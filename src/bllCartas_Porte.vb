@@ -434,19 +434,13 @@ Partial Public Class bllCartas_Porte
         Dim lista As List(Of CodigoPostalInterno) = bllCodigos_Postais.ListaInternosSemRotaESCach
 
 
-        Dim Servico = umaCarta_Porte.Servico
-        Dim listVolumetriaServico As New List(Of clsVolumetriaServico)
         Dim umCliente As clsUtilizadores = bllUtilizadores.FichaCompleta(umaCarta_Porte.Utilizador)
         Dim EntidadeCliente = Entidades.Ficha(umCliente.Entidade.Value).Codigo
-        Dim ServicoFicha As clsServicos = bllServicos.Ficha(Servico)
         If lista IsNot Nothing AndAlso
             umaCarta_Porte.PaisDestinatario.ToUpper = "PT" AndAlso
             umaCarta_Porte.PaisRemetente.ToUpper = "PT" Then
 
             Dim cp As CodigoPostalInterno = lista.Where(Function(c) c.CodigoPostal = umaCarta_Porte.CodigoPostalDestinatario AndAlso c.Localidade.ToUpper = umaCarta_Porte.CidadeDestinatario.ToUpper).FirstOrDefault
-
-            bllUtilizadores.FichaCompleta(umaCarta_Porte.Utilizador)
-            EntidadeCliente = Entidades.Ficha(umCliente.Entidade.Value).Codigo
 
 
             If cp IsNot Nothing Then
