@@ -96,7 +96,6 @@ Public Class PedidosCartaPorte
             res.CidadeRemetente = umPedido.MoradaRemetente.Cidade
             res.USA_EstadoRemetente = umPedido.MoradaRemetente.Estado
             res.EmailRemetente = umPedido.MoradaRemetente.Email
-            res.PaisRemetente = umPedido.MoradaRemetente.Pais
 
             res.NomeDestinatario = umPedido.MoradaDestinatario.Nome
             res.Para = umPedido.MoradaDestinatario.Contacto
@@ -108,7 +107,6 @@ Public Class PedidosCartaPorte
             res.CidadeDestinatario = umPedido.MoradaDestinatario.Cidade
             res.USA_EstadoDestinatario = umPedido.MoradaDestinatario.Estado
             res.EmailDestinatario = umPedido.MoradaDestinatario.Email
-            res.PaisDestinatario = umPedido.MoradaDestinatario.Pais
             res.Tipo_Destinatario = "E"c
 
             ' Cash on delivery is flagged only for a positive amount, while the amount itself is
@@ -138,7 +136,7 @@ Public Class PedidosCartaPorte
                 ' The total weight is split evenly; 12 over 3 boxes gives 4 each and 10 over 3
                 ' gives 3.333. The loop only runs with at least one box, so the divisor is never
                 ' zero here.
-                pack.Peso = umPedido.PesoTotal / CInt(umPedido.NCaixas)
+                pack.Peso = umPedido.PesoTotal / umPedido.NCaixas
                 pack.Tipo_Pacote = umPedido.TipoPacote
 
                 res.Pacotes.Add(pack)

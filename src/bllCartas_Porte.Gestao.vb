@@ -78,7 +78,7 @@ Partial Public Class bllCartas_Porte
         If umaCartaPorte Is Nothing Then
             umaCartaPorte = New Classes.clsCartas_Porte
         End If
-        ' The customer's record is read because the else branch below needs its payment defaults.
+        ' The customer's record is read because the branch below needs its payment defaults.
         Dim UserInc = bllUtilizadores.FichaCompleta(umaCartaPorte.Cliente)
         ' The state, number, series, partner-carrier fields, pickup number and user are all
         ' cleared, so the copy carries nothing that ties it to the source shipment or its partner
@@ -95,12 +95,7 @@ Partial Public Class bllCartas_Porte
         ' Payment settings are kept from the source when carriage is paid on account, or when it
         ' is paid by a third party other than this one account. In every other case, including
         ' third-party payment by this account, they are replaced with the customer's defaults.
-        If umaCartaPorte.PagamentoPortes = Classes.PagamentoPortesTipo.Conta OrElse (umaCartaPorte.PagamentoPortes = Classes.PagamentoPortesTipo.Transportado AndAlso umaCartaPorte.ContaTerceiros <> "Y6W565") Then
-            umaCartaPorte.PagamentoPortes = umaCartaPorte.PagamentoPortes
-            umaCartaPorte.ContaTerceiros = umaCartaPorte.ContaTerceiros
-            umaCartaPorte.PagamentoDespesasAlfandegarias = umaCartaPorte.PagamentoDespesasAlfandegarias
-            umaCartaPorte.PagamentoDespesasAlfandegariasConta = umaCartaPorte.PagamentoDespesasAlfandegariasConta
-        Else
+        If Not (umaCartaPorte.PagamentoPortes = Classes.PagamentoPortesTipo.Conta OrElse (umaCartaPorte.PagamentoPortes = Classes.PagamentoPortesTipo.Transportado AndAlso umaCartaPorte.ContaTerceiros <> "Y6W565")) Then
             ' UserInc comes from bllUtilizadores.FichaCompleta above, so a customer it cannot find
             ' makes these lines throw.
             umaCartaPorte.PagamentoPortes = UserInc.PagamentoPortes

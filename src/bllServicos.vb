@@ -102,7 +102,7 @@ Public Class bllServicos
         ' Keeps only weights above zero, with order and duplicates unchanged, and writes the
         ' result back into the caller's object. For example, {0, 2.5, -1, 5} becomes {2.5, 5}.
         ' This happens even if the next check throws.
-        umRegisto.Pesos = umRegisto.Pesos.Where(Function(x) x > 0).Select(Function(x) x).ToList
+        umRegisto.Pesos = umRegisto.Pesos.Where(Function(x) x > 0).ToList
         ' Checked after filtering, so a list of only zero or negative weights is rejected like a
         ' missing one.
         If (umRegisto.Pesos.Count = 0) Then Throw New Exception("Tem de especificar os pesos!")
@@ -129,7 +129,7 @@ Public Class bllServicos
         If (umRegisto.Paises Is Nothing) Then Throw New Exception("Tem de especificar os paises!")
         ' Drops entries whose Pais is null or empty and replaces the caller's list. For example,
         ' three countries with one blank code leave two.
-        umRegisto.Paises = umRegisto.Paises.Where(Function(x) (Not String.IsNullOrEmpty(x.Pais))).Select(Function(x) x).ToList
+        umRegisto.Paises = umRegisto.Paises.Where(Function(x) (Not String.IsNullOrEmpty(x.Pais))).ToList
         ' Checked after filtering, so a list of only blank codes gets the same message as a
         ' missing list.
         If (umRegisto.Paises.Count = 0) Then Throw New Exception("Tem de especificar os paises!")
@@ -183,9 +183,7 @@ Public Class bllServicos
 
         Dim modelosTrabalho As List(Of EmpresaClienteServicoPrecos) = dalServicos.GetInstance().getEmpresaClienteTabelaPrecos(Cliente, Servicos, Tipo)
 
-        Dim resultado As Classes.EtiquetaPDFReturn = TransReports.Gerar.ImprimirTabela(modelosTrabalho, Tipo, Agrupar)
-
-        Return resultado
+        Return TransReports.Gerar.ImprimirTabela(modelosTrabalho, Tipo, Agrupar)
 
     End Function
 

@@ -605,10 +605,6 @@ Public Class bllUtilizadores
     End Function
 
     Public Shared Function TemPermisssao(ByVal Permissao As Integer) As Boolean
-        If String.IsNullOrEmpty(Permissao) Then
-            Return False
-        End If
-
         Return UtilizadorAtual IsNot Nothing AndAlso UtilizadorAtual.Permissoes IsNot Nothing AndAlso UtilizadorAtual.Permissoes.Where(Function(x) x.Permissao = Permissao).FirstOrDefault IsNot Nothing
     End Function
 

@@ -229,7 +229,7 @@ Public Class bllCaixas
     ''' </summary>
     Public Shared Sub Enviar_Email(Cliente As String, PackingList As List(Of Classes.Logistica.PackingListCaixas), emailUtilizador As String, Operador As String)
 
-        Dim isUtilizador As Boolean = False
+        Dim existemDivergencias As Boolean = False
         Dim UtilizadorInstance As Classes.clsUtilizadores = bllUtilizadores.Ficha(Cliente)
         If UtilizadorInstance Is Nothing Then
             Throw New Exception("O cliente não foi encontrado")
@@ -243,7 +243,7 @@ Public Class bllCaixas
         For Each PL In PackingList
             ' Reset per packing list, so the "no discrepancies" row is decided for each table on
             ' its own.
-            isUtilizador = False
+            existemDivergencias = False
             strtabla &= "<br />"
 
             strtabla &= "<style>table, td, th{border:1px solid black; border-spacing:0;border-collapse:collapse;}th{background-color:blue;color:white;}</style>"
@@ -268,12 +268,12 @@ Public Class bllCaixas
                     ' value means more boxes were scanned than documented.
                     strtabla &= "<td>" & loc.NCaixas - loc.Picadas & "</td>"
                     strtabla &= "</tr>"
-                    isUtilizador = True
+                    existemDivergencias = True
                     Contador += 1
                 End If
             Next
 
-            If Not isUtilizador Then
+            If Not existemDivergencias Then
                 strtabla &= "<tr " & IIf(Contador Mod 2 = 0, "", " style=""background-color: #EAEAEA"" ") & ">"
                 strtabla &= "<td>" & PL.PackingList & "</td>"
                 strtabla &= "<td colspan=""4"">Não foram encontradas divergências.</td>"
