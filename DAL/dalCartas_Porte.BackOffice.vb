@@ -21,7 +21,7 @@ Partial Public Class dalCartas_Porte
         Return CType(id, Guid)
     End Function
 
-    ' E1 / E2: cash on delivery and signed documents
+    ' Cash on delivery and signed documents
     Public Sub AdicionarCartaPorteCOD(ByVal Serie As String, ByVal Carta_Porte As Integer, ByVal Valor As Decimal, ByVal Operador As String)
         Dim id = BOIdCP(Serie, Carta_Porte)
         Executar("UPDATE cartas_porte SET contra_reembolso = true, valor = @p1 WHERE id = @p0", id, Valor)
@@ -145,7 +145,7 @@ Partial Public Class dalCartas_Porte
         Return LerLista(Of clsEntregasEstafeta)(BOSqlEntregas & " ORDER BY e.data", Data, Estafeta)
     End Function
 
-    ' E3: billing
+    ' Billing
     Private Const BOSqlNotas As String = "SELECT cp.* FROM cartas_porte cp "
 
     Public Function Lista_Faturacao(ByVal Carta_Porte As List(Of String)) As List(Of clsCartas_Porte)
@@ -238,7 +238,7 @@ Partial Public Class dalCartas_Porte
         Log(alteracao.CartaPorte, Operador, "Empresa: " & alteracao.Empresa_Externa)
     End Sub
 
-    ' E4: billing alerts
+    ' Billing alerts
     Private Const BOSqlAlertas As String = "SELECT a.id, a.cartaporte, cp.cartaporte AS numerocartaporte, a.alerta, t.descricao, a.observacoes, a.data, a.operador, a.operadoraprovacao " &
         "FROM cp_alertas_faturacao a JOIN alertas_faturacao t ON t.alerta = a.alerta JOIN cartas_porte cp ON cp.id = a.cartaporte WHERE NOT a.tratado "
 
@@ -272,7 +272,7 @@ Partial Public Class dalCartas_Porte
         Executar("UPDATE cp_alertas_faturacao SET operadoraprovacao = @p1, dataaprovacao = now() WHERE id = @p0", umPedido.ID, umPedido.OperadorAprovacao)
     End Sub
 
-    ' E5: carrier exports
+    ' Carrier exports
     Public Function Ver_Cartas_Porte_Exportar(ByVal Empresa As String, ByVal Servicos As List(Of String)) As ComponentModel.BindingList(Of ClienteCartasPorte)
         Return New ComponentModel.BindingList(Of ClienteCartasPorte)(LerLista(Of ClienteCartasPorte)(
             "SELECT cp.* FROM cartas_porte cp WHERE NOT cp.recolha_exportada AND " & BOAtiva & " AND cp.servico = ANY(@p1) AND " & BOEmpresa(0) & " ORDER BY cp.data",
@@ -342,7 +342,7 @@ Partial Public Class dalCartas_Porte
         EmTransacao(Sub() auditoria.ForEach(AddressOf AuditarVolume))
     End Sub
 
-    ' E6: follow-up
+    ' Follow-up
     Private Const BOSqlSeguimento As String = "SELECT cp.*, (SELECT max(e.data) FROM cp_estados e WHERE e.serie = cp.serie AND e.carta_porte = cp.carta_porte) AS dataestado, " &
         "s.observacoes, coalesce(s.erro_faturacao, false) AS erro_faturacao, coalesce(s.acompanhamentomanual, false) AS acompanhamentomanual " &
         "FROM cartas_porte cp LEFT JOIN cp_seguimentos s ON s.id = cp.id WHERE " & BOAtiva & " "
@@ -389,7 +389,7 @@ Partial Public Class dalCartas_Porte
                                                  BOEmpresa(0) & " GROUP BY cp.cliente ORDER BY cp.cliente", Empresa, Filial, Dia)
     End Function
 
-    ' E7: insurance
+    ' Insurance
     Public Function Ver_Cartas_Porte_Seguro() As List(Of CartaPorteSeguro)
         Return LerLista(Of CartaPorteSeguro)("SELECT cp.* FROM cartas_porte cp WHERE cp.seguro AND " & BOAtiva & " AND NOT EXISTS (SELECT 1 FROM cp_seguros s WHERE s.id = cp.id) ORDER BY cp.data")
     End Function
@@ -398,7 +398,7 @@ Partial Public Class dalCartas_Porte
         Executar("INSERT INTO cp_seguros (id) SELECT x FROM unnest(@p0::uuid[]) x ON CONFLICT DO NOTHING", lstCPs.Select(Function(c) c.ID).ToArray())
     End Sub
 
-    ' E8: deliveries and proofs
+    ' Deliveries and proofs
     Private Shared Function BOIdNumero(ByVal Numero As String) As Guid
         Dim id = Valor("SELECT id FROM cartas_porte WHERE cartaporte = @p0 OR num_carta_porte_ext = @p0 ORDER BY data DESC LIMIT 1", Numero)
         If id Is Nothing Then Throw New Exception("Carta de porte inexistente: " & Numero)
@@ -457,7 +457,7 @@ Partial Public Class dalCartas_Porte
                                                                                                             End Function).ToList()}
     End Function
 
-    ' D12: tracking
+    ' Tracking
     Private Shared Function BOEstados(ByVal Condicao As String, ParamArray p() As Object) As List(Of clsCP_Estados)
         Return LerLista(Of clsCP_Estados)("SELECT e.* FROM cp_estados e JOIN cartas_porte cp ON cp.serie = e.serie AND cp.carta_porte = e.carta_porte WHERE " & Condicao & " ORDER BY e.data, e.id", p)
     End Function
@@ -516,7 +516,7 @@ Partial Public Class dalCartas_Porte
                                     "WHERE cp.cliente = @p0 AND d.data >= @p1 AND d.url IS NOT NULL ORDER BY d.data", cliente, Data)
     End Function
 
-    ' D13: notifications
+    ' Notifications
     Public Function ListaPorNotificar(ByVal Cliente As String) As List(Of NotificacaoTracking)
         Return LerLista(Of NotificacaoTracking)("SELECT cp.id, cp.cartaporte, cp.referenciacliente, cp.nomedestinatario, cp.emaildestinatario, e.estado, e.data " &
                                                 "FROM cartas_porte cp JOIN LATERAL (SELECT * FROM cp_estados x WHERE x.serie = cp.serie AND x.carta_porte = cp.carta_porte ORDER BY x.data DESC, x.id DESC LIMIT 1) e ON true " &

@@ -41,10 +41,10 @@ Public Class dalJQLista
 
         Dim resultado As New clsJQLista With {.Registos = CInt(Valor("SELECT count(*)" & sqlTabela, parametros.ToArray()))}
         resultado.Total = CInt(Math.Ceiling(resultado.Registos / Tamanho))
-        resultado.Pagina = Math.Max(1, Math.Min(CInt(Pagina), resultado.Total))
+        resultado.Pagina = Math.Max(1, Math.Min(Pagina, resultado.Total))
         Dim n = parametros.Count
         parametros.Add(CInt(Tamanho))
-        parametros.Add((resultado.Pagina - 1) * CInt(Tamanho))
+        parametros.Add((resultado.Pagina - 1) * Tamanho)
         resultado.Linhas = dalBase.Tabela("SELECT *" & sqlTabela & If(ordenacao.Count > 0, " ORDER BY " & String.Join(", ", ordenacao), "") &
                                   " LIMIT @p" & n & " OFFSET @p" & (n + 1), parametros.ToArray())
         Return resultado

@@ -47,7 +47,7 @@ Public Class dalServicos
     Public Function ListaAtivosETiposDeVolumes() As List(Of clsServicos)
         Dim l = ListaAtivos()
         For Each s In l
-            s.TiposVolumesExtras = Da(Of ServicoTipoVolumeExtra)("servico_tipos_volume_extra", s.Servico, "")
+            s.TiposVolumesExtras = LerServicoCliente(Of ServicoTipoVolumeExtra)("servico_tipos_volume_extra", s.Servico, "")
         Next
         Return l
     End Function
@@ -132,7 +132,7 @@ Public Class dalServicos
         Executar("DELETE FROM servico_tipos_volume_extra WHERE servico = @p0 AND cliente = @p1 AND pacote = @p2", r.Servico, If(r.Cliente, ""), r.Pacote)
     End Sub
 
-    Private Shared Function Da(Of T As New)(tabela As String, Servico As String, Cliente As String, Optional ordem As String = "pacote") As List(Of T)
+    Private Shared Function LerServicoCliente(Of T As New)(tabela As String, Servico As String, Cliente As String, Optional ordem As String = "pacote") As List(Of T)
         Return LerLista(Of T)("SELECT * FROM " & tabela & " WHERE servico = @p0 AND cliente = @p1 ORDER BY " & ordem, Servico, Cliente)
     End Function
 
@@ -151,10 +151,10 @@ Public Class dalServicos
         For Each p In r.PacotesPesos
             p.Pesos = Coluna(Of Decimal)("SELECT peso FROM pesos WHERE servico = @p0 AND pacote = @p1 ORDER BY peso", Servico, p.Pacote)
         Next
-        r.Precos = Da(Of clsZonas_Precos)("zonas_precos", Servico, t, "zona, pacote, peso")
-        r.PrecosKG = Da(Of clsZona_Preco_KG)("zona_preco_kg", Servico, t, "zona, pacote")
+        r.Precos = LerServicoCliente(Of clsZonas_Precos)("zonas_precos", Servico, t, "zona, pacote, peso")
+        r.PrecosKG = LerServicoCliente(Of clsZona_Preco_KG)("zona_preco_kg", Servico, t, "zona, pacote")
         r.CustosAdicionais = LerLista(Of ServicoCustoAdicional)("SELECT c.*, COALESCE(v.valor, 0) AS valor FROM custos_adicionais c LEFT JOIN servico_custos_adicionais v ON v.custoadicional = c.custoadicional AND v.servico = @p0 AND v.cliente = @p1 ORDER BY 1", Servico, t)
-        r.TiposVolumesExtras = Da(Of ServicoTipoVolumeExtra)("servico_tipos_volume_extra", Servico, t)
+        r.TiposVolumesExtras = LerServicoCliente(Of ServicoTipoVolumeExtra)("servico_tipos_volume_extra", Servico, t)
         Return r
     End Function
 

@@ -3,7 +3,6 @@
 Imports System.Collections
 Imports System.Reflection
 Imports System.Text
-Imports Classes
 
 Namespace TransReports
 
