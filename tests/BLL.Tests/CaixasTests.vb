@@ -26,7 +26,7 @@ End Module
 Public Class CaixasTests
 
     <Fact>
-    Public Sub Caixa_InsereLeMoveePicaEElimina()
+    Public Sub Caixa_InsereLeMoveEPicaEElimina()
         Dim c = LogCliente(), p1 = LogPosicao(), p2 = LogPosicao()
         Dim x = LogCaixa(c, "L1", "PLX", p1)
         bllCaixas.Inserir(x)

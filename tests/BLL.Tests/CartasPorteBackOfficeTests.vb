@@ -14,17 +14,13 @@ Public Class CartasPorteBackOfficeTests
         Return New CartaPorteExtra With {.CartaPorte = id, .Extra = extra, .Descricao = d, .Valor = v}
     End Function
 
-    Private Shared Function L(ParamArray s() As String) As List(Of String)
-        Return s.ToList()
-    End Function
-
     Private Shared ReadOnly COD As Action(Of clsCartas_Porte) = Sub(c)
                                                                    c.Contra_Reembolso = True
                                                                    c.Valor = 25
                                                                End Sub
 
     <Fact>
-    Public Sub E1_ContraReembolso()
+    Public Sub ContraReembolso()
         Dim cp = Carta(COD)
         Dim outra = Carta(COD)
         B.AdicionarCartaPorteCOD(cp.Serie, cp.Carta_Porte, 30, "op")
@@ -51,7 +47,7 @@ Public Class CartasPorteBackOfficeTests
     End Sub
 
     <Fact>
-    Public Sub E1_getCartasPorteCOD_FiltraPelaFilialDoUtilizador()
+    Public Sub getCartasPorteCOD_FiltraPelaFilialDoUtilizador()
         Dim filial = Chave("F")
         Dim cp = Carta(Sub(c)
                            COD(c)
@@ -74,7 +70,7 @@ Public Class CartasPorteBackOfficeTests
     End Sub
 
     <Fact>
-    Public Sub E2_DocumentosAssinados()
+    Public Sub DocumentosAssinados()
         Dim cp = Carta()
         Dim outra = Carta(Sub(c) c.Pedido_Documento = True)
         B.AdicionarCartaPorteDAC(cp.Serie, cp.Carta_Porte, "op")
@@ -92,18 +88,18 @@ Public Class CartasPorteBackOfficeTests
     End Sub
 
     <Fact>
-    Public Sub E3_Faturacao()
+    Public Sub Faturacao()
         Dim cp = Carta()
         Dim anulada = Carta()
         Dim id = Guid.Parse(cp.ID)
         B.Anular(anulada.Carta_Porte, anulada.Serie, anulada.Cliente, "op")
         Assert.Contains(cp.CartaPorte, B.Cartas_Porte_Faturar(Today))
         Assert.DoesNotContain(anulada.CartaPorte, B.Cartas_Porte_Faturar(Today))
-        Assert.Equal(cp.ID, B.Lista_Faturacao(L(cp.CartaPorte)).Single().ID)
+        Assert.Equal(cp.ID, B.Lista_Faturacao(Ls(cp.CartaPorte)).Single().ID)
         Assert.Contains(B.Lista_Faturacao(Today, Today), Function(x) x.ID = cp.ID)
         B.RegistarFaturacao({cp}.ToList())
         Assert.DoesNotContain(cp.CartaPorte, B.Cartas_Porte_Faturar(Today))
-        Assert.Equal({anulada.CartaPorte}, B.verCartasPorteAnulasFaturacao(L(cp.CartaPorte, anulada.CartaPorte)))
+        Assert.Equal({anulada.CartaPorte}, B.verCartasPorteAnulasFaturacao(Ls(cp.CartaPorte, anulada.CartaPorte)))
 
         B.AlterarObservacoes(cp.CartaPorte, "preço errado", True, False, "SF", "op")
         Dim erro = B.ver_Cartas_Porte_Erro_Faturacao().Single(Function(x) x.CartaPorte = cp.CartaPorte)
@@ -127,7 +123,7 @@ Public Class CartasPorteBackOfficeTests
     End Sub
 
     <Fact>
-    Public Sub E3_RegrasCustoExtraEPrecoManual()
+    Public Sub RegrasCustoExtraEPrecoManual()
         Dim id = Guid.Parse(Carta().ID)
         Dim ins = Sub(e As CartaPorteExtra) B.InserirCartaorteCustoExtra(e, "op")
         Assert.Equal("Extra valor inválido", Erro(Sub() ins(Nothing)))
@@ -148,7 +144,7 @@ Public Class CartasPorteBackOfficeTests
     End Sub
 
     <Fact>
-    Public Sub E4_AlertasFaturacao()
+    Public Sub AlertasFaturacao()
         Assert.Contains(B.getAlertasFaturacao(), Function(a) a.AprovacaoAdministracao)
         Dim id = Guid.Parse(Carta().ID)
         Dim alerta As New CartaPorteAlertaFaturacao With {.CartaPorte = id, .Alerta = 1, .Observacoes = "rever", .Operador = "op"}
@@ -169,7 +165,7 @@ Public Class CartasPorteBackOfficeTests
     End Sub
 
     <Fact>
-    Public Sub E4_RegrasAlertas()
+    Public Sub RegrasAlertas()
         Dim id As Guid? = Guid.NewGuid()
         Dim gravar = Sub(a As CartaPorteAlertaFaturacao) B.gravarAlerta(a)
         Assert.Equal("Alerta inválido", Erro(Sub() gravar(Nothing)))
@@ -185,26 +181,26 @@ Public Class CartasPorteBackOfficeTests
     End Sub
 
     <Fact>
-    Public Sub E5_Exportacoes()
+    Public Sub Exportacoes()
         Dim servico = NovoServico()
         Dim cp = Carta(Servico:=servico)
-        Dim servicos = L(servico.Servico)
+        Dim servicos = Ls(servico.Servico)
         Assert.Contains(B.Ver_Cartas_Porte_Exportar("", servicos), Function(x) x.CartaPorte = cp.CartaPorte)
-        B.RegistarExportacao(L(cp.ID))
+        B.RegistarExportacao(Ls(cp.ID))
         Assert.Empty(B.Ver_Cartas_Porte_Exportar("", servicos))
         B.AnularExportacao(cp.Serie, cp.Carta_Porte, "op")
         Assert.Single(B.Ver_Cartas_Porte_Exportar("", servicos))
-        B.RegistarRecolhaExportacao(L(cp.ID))
+        B.RegistarRecolhaExportacao(Ls(cp.ID))
         Assert.Empty(B.Ver_Cartas_Porte_Exportar("", servicos))
         B.AnularExportacao(cp.Serie, cp.Carta_Porte, "op")
 
         Dim trk = Chave("1Z", 12)
         B.Alterar_Carta_Porte_Empresa_Ext(cp.Serie, cp.Carta_Porte, "ups", trk, "11")
-        Dim lista = L(trk)
+        Dim lista = Ls(trk)
         Assert.Equal(cp.CartaPorte, B.Lista_Cartas_Porte_N_Ext("ups", lista).Single().CartaPorte)
         Assert.Equal(cp.Cliente, B.Lista_Cartas_Porte_N_Ext_UPS(lista).Single().Cliente)
         Assert.Equal("11", B.Ver_Carta_Porte_N_Ext("ups", trk).Servico_Ext)
-        Assert.Equal(lista, B.ExistTrackingNumbers(L(trk, Chave("1Z", 12))))
+        Assert.Equal(lista, B.ExistTrackingNumbers(Ls(trk, Chave("1Z", 12))))
         Assert.Single(B.Lista_UPS().Single(Function(x) x.CartaPorte = cp.CartaPorte).Pacotes)
 
         Dim trk2 = Chave("1Z", 12)
@@ -212,7 +208,7 @@ Public Class CartasPorteBackOfficeTests
         ups.Num_Carta_Porte_Ext = trk2
         B.InserirCartasPorteUPS({ups}.ToList())
         B.InserirCartasPorteUPS({ups}.ToList())
-        Assert.Equal(ups.CartaPorte, B.Lista_Cartas_Porte_N_Ext_UPS(L(trk2)).Single().CartaPorte)
+        Assert.Equal(ups.CartaPorte, B.Lista_Cartas_Porte_N_Ext_UPS(Ls(trk2)).Single().CartaPorte)
         Assert.NotNull(B.getContasUPS())
         B.AuditarVolume(New AuditoriaVolume With {.CartaPorte = cp.CartaPorte, .Peso = 3, .Operador = "op"})
         B.AuditarVolumes({New AuditoriaVolume With {.CartaPorte = cp.CartaPorte, .Peso = 4}}.ToList())
@@ -220,7 +216,7 @@ Public Class CartasPorteBackOfficeTests
     End Sub
 
     <Fact>
-    Public Sub E6_Seguimento()
+    Public Sub Seguimento()
         Dim servico = NovoServico()
         Dim cp = Carta(Servico:=servico)
         Assert.Contains(B.ListaAbertas(), Function(x) x.CartaPorte = cp.CartaPorte)
@@ -244,7 +240,7 @@ Public Class CartasPorteBackOfficeTests
     End Sub
 
     <Fact>
-    Public Sub E7_Seguro()
+    Public Sub Seguro()
         Dim cp = Carta(Sub(c)
                            c.Seguro = True
                            c.Valor_Mercadoria = 100
@@ -256,7 +252,7 @@ Public Class CartasPorteBackOfficeTests
     End Sub
 
     <Fact>
-    Public Sub E8_EntregasEProvas()
+    Public Sub EntregasEProvas()
         Dim cp = Carta()
         Dim estafeta = Chave("E")
         B.RegistarEntregas({New RegistoEntrega With {.CartaPorte = cp.CartaPorte, .Estafeta = estafeta, .Data = Now, .Assinatura = "Ana", .Imagem = {1, 2}}}.ToList())
@@ -279,7 +275,7 @@ Public Class CartasPorteBackOfficeTests
     End Sub
 
     <Fact>
-    Public Sub E9_ImprimirReclamacao()
+    Public Sub ImprimirReclamacao()
         Dim cp = Carta()
         Assert.Null(B.ImprimirReclamacao(Chave("X")))
         Assert.Null(B.ImprimirReclamacao(cp.CartaPorte))
@@ -290,7 +286,7 @@ Public Class CartasPorteBackOfficeTests
     End Sub
 
     <Fact>
-    Public Sub D12_Tracking()
+    Public Sub Tracking()
         Dim cp = Carta()
         B.AlterarEstado(cp.Carta_Porte, cp.Serie, "Em trânsito", "", "op")
         Dim n = bllCP_Estados.Lista(cp.Carta_Porte, cp.Serie).Count
@@ -305,13 +301,13 @@ Public Class CartasPorteBackOfficeTests
         Assert.Null(B.TrackingAWB("", "", "", cp.Cliente))
         Assert.Equal(n, bllCP_Estados.Tracking(cp.Carta_Porte, cp.Serie, "4000-001").Count)
         Assert.Equal(n, bllCP_Estados.Tracking(cp.CartaPorte, cp.Cliente).Count)
-        Assert.Equal("Em trânsito", B.verificaCartasPorteEstado(L(cp.CartaPorte)).Single().Estado)
-        Assert.Equal(cp.CartaPorte, B.getClienteReferenciaCartasPorte(cp.Cliente, L(cp.ReferenciaCliente)).Single().CartaPorte)
+        Assert.Equal("Em trânsito", B.verificaCartasPorteEstado(Ls(cp.CartaPorte)).Single().Estado)
+        Assert.Equal(cp.CartaPorte, B.getClienteReferenciaCartasPorte(cp.Cliente, Ls(cp.ReferenciaCliente)).Single().CartaPorte)
         Assert.Equal(n, B.ListaAtualizacaoEstados(cp.Cliente, Today).Count)
     End Sub
 
     <Fact>
-    Public Sub D13_Notificacoes()
+    Public Sub Notificacoes()
         Dim cp = Carta()
         Dim id = Guid.Parse(cp.ID)
         Assert.Equal(id, B.ListaPorNotificar(cp.Cliente).Single().ID)

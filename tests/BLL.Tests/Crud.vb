@@ -1,6 +1,6 @@
 Imports System.Reflection
 
-Friend Module CrudA1
+Friend Module Crud
 
     ''' <summary>The BLL class's Inserir, Ficha, Alterar, Lista and Eliminar in turn; reads hold what was given.</summary>
     Friend Sub Ciclo(Of T)(bll As Type, um As T, mudar As Action(Of T), ParamArray chave() As Object)

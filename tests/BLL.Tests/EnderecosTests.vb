@@ -32,16 +32,15 @@ Public Class EnderecosTests
 
     <Fact>
     Public Sub Validar_JuntaAsMensagens_EEliminarRecusaChavesVazias()
-        Dim erro = Function(a As Action) Assert.Throws(Of Exception)(a).Message
-        Dim ex = erro(Sub() En.Inserir(New clsEnderecos With {.Pais = "ca"}))
+        Dim ex = Falha(Sub() En.Inserir(New clsEnderecos With {.Pais = "ca"}))
         For Each m In {"o nome do", "o nome" & Environment.NewLine, "a primeira", "o código", "a localidade", "o telefone", "o estado"}
             Assert.Contains("Tem de especificar " & m, ex)
         Next
         Dim e = Novo(Chave("U"), "X")
         e.USA_Estado = ""
-        Assert.Equal("Tem de especificar o estado" & Environment.NewLine, erro(Sub() En.Inserir(e)))
-        Assert.Equal({"ID do endereço.", "ID do endereço.", "cliente.", "utilizador."}, {erro(Sub() En.Eliminar("")), erro(Sub() En.Eliminar(Nothing, "u")),
-                     erro(Sub() En.Eliminar("x", "")), erro(Sub() En.Eliminar_Todos(Nothing))}.Select(Function(m) m.Replace("Tem de especificar o ", "")))
+        Assert.Equal("Tem de especificar o estado" & Environment.NewLine, Falha(Sub() En.Inserir(e)))
+        Assert.Equal({"ID do endereço.", "ID do endereço.", "cliente.", "utilizador."}, {Falha(Sub() En.Eliminar("")), Falha(Sub() En.Eliminar(Nothing, "u")),
+                     Falha(Sub() En.Eliminar("x", "")), Falha(Sub() En.Eliminar_Todos(Nothing))}.Select(Function(m) m.Replace("Tem de especificar o ", "")))
     End Sub
 
 End Class

@@ -1,6 +1,6 @@
 Imports Classes
 
-Friend Module TestesB
+Friend Module ErrosComum
     Function Falha(ByVal accao As Action) As String
         Return Assert.Throws(Of Exception)(accao).Message
     End Function

@@ -1,6 +1,6 @@
 Imports Classes
 
-Friend Module TestesF
+Friend Module ListasComum
     Function Ls(Of T)(ParamArray x() As T) As List(Of T)
         Return x.ToList()
     End Function
